@@ -1,0 +1,54 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents picPreview As System.Windows.Forms.PictureBox
+    Friend WithEvents sbEmulator As C64Archiv.SideButton
+    Friend WithEvents mnuSplitLists As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents imgMain As System.Windows.Forms.ImageList
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuImportFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuImportFolder As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuCheckDB As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuCompactDB As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuOptions As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents grFolder As C64Archiv.SideGroup
+    Friend WithEvents tbImportFolder As System.Windows.Forms.ToolStripSplitButton
+    Friend WithEvents tbImportFile As System.Windows.Forms.ToolStripSplitButton
+    Friend WithEvents spltC64ButtonLabel As System.Windows.Forms.SplitContainer
+    Friend WithEvents cmdAllC64 As System.Windows.Forms.Button
+    Friend WithEvents lblC64List As LabelGradient.LabelGradient
+    Friend WithEvents tbDelete As System.Windows.Forms.ToolStripButton
+    Friend WithEvents popMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnuStart As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDetails As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDelete As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuOpenPath As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuRefreshFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lvProfils As System.Windows.Forms.ListView
+    Friend WithEvents mnuCreateLangFiles As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator9 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuInfo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tbOpenDB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents mnuCopy As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuMove As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tbFilter As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents popEditProfil As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents popEdit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popDeleteDB As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents popDelete As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents popUpSepC64File As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuExtractPrg As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btToggleFont As System.Windows.Forms.Button
+    Friend WithEvents lblFavorites As System.Windows.Forms.CheckBox
+    Friend WithEvents mnuBasHex As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuPage As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tbBasHex As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+End Class
