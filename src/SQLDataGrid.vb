@@ -457,7 +457,7 @@ Public Class SQLDataGrid : Inherits DataGridView
             m_DGV = DGV
         End Sub
 
-        Default Public ReadOnly Property Cells(ByVal DataColumn As String) As String
+        Default Public ReadOnly Property Item(ByVal DataColumn As String) As String
             Get
                 ' Reading a cell may load a page from the database when the row is outside both
                 ' cached pages.

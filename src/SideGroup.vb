@@ -217,7 +217,7 @@ Public Class SideGroup
     End Property
 
     <System.ComponentModel.DefaultValue(True), System.ComponentModel.Category("C64Archiv")> _
-    Public Property Opened(Optional ByVal Sliding As Boolean = True) As Boolean
+    Default Public Property Opened(ByVal Sliding As Boolean) As Boolean
         Get
             ' A group without visible buttons always reports closed; the count comes from the last
             ' Height or Bounds evaluation.

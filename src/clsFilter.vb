@@ -14,7 +14,7 @@ Public Class clsFilter
         Items = New Dictionary(Of Integer, clsFilterItem)
     End Sub
 
-    Public Sub New(ByVal tName As String, ByVal iID As Integer)
+    Public Sub New(ByVal tName As String, Optional ByVal iID As Integer = 0)
         Items = New Dictionary(Of Integer, clsFilterItem)
         Name = tName
         ID = iID

@@ -7,9 +7,9 @@ Imports C64Archiv.LabelGradient
 Partial Friend Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private WithEvents C64FileList As SQLDataGrid
-    Private WithEvents ChronicList As SQLDataGrid
-    Private WithEvents MainFileList As SQLDataGrid
+    Private WithEvents C64FileList As New SQLDataGrid
+    Private WithEvents ChronicList As New SQLDataGrid
+    Private WithEvents MainFileList As New SQLDataGrid
 
     Private WithEvents OptionsForm As frmOptions
 

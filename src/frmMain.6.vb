@@ -15,9 +15,6 @@ Imports C64Archiv.CFDataGridView
 Partial Friend Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Property C64FileList As SQLDataGrid
-    Private Property ChronicList As SQLDataGrid
-    Private Property MainFileList As SQLDataGrid
 
 #Region "List procedures"
 

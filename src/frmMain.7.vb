@@ -9,10 +9,7 @@ Imports System.Diagnostics
 Partial Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Friend C64FileList As New SQLDataGrid
-    Friend ChronicList As New SQLDataGrid
     Friend FileManager As New clsImport
-    Friend MainFileList As New SQLDataGrid
     Private mtLastWhere As New StringBuilder
     Friend TypeManager As New FileExtension
     Private ListTimer As New Stopwatch

@@ -10,6 +10,9 @@ Imports System.Resources
 Partial Friend Class frmMain
     Inherits Form
 
+    Private mfRefreshPreview As Boolean
+    Private mfStartSidProcess As Boolean
+
     Private Sub ShowPreview()
         Dim mtDBPath As String = ""
         Dim mtResultPath As String

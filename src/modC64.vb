@@ -1,6 +1,6 @@
 Imports System.IO
 
-Module modC64
+Partial Public Module modC64
 
 
     ''' <summary>

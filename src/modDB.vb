@@ -216,6 +216,7 @@ Module modDB
         CreateTables = 1
         CreateIndexes = 2
         DropIndexes = 4
+        NewDB_All = CreateTables Or CreateIndexes
     End Enum
     Public Const MSACCESS_CONNECTION As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source="
     Public Const SQLITE_CONNECTION As String = "Data Source="
@@ -232,22 +233,6 @@ Module modDB
     Public Const FILE_ATTRIBUTE_TEMPORARY As Integer = &H100
     Public Const FILE_ATTRIBUTE_COMPRESSED As Integer = &H800
 
-    Public Declare Auto Function FindFirstFile Lib "kernel32.dll" Alias "FindFirstFile" (ByVal fileName As String, <[In](), Out()> ByVal data As W32Find_Data) As SafeFindHandle
-    ''' <summary>
-    ''' The Auto character set uses the wide API on Windows NT systems, which matches the
-    ''' CharSet.Auto layout of W32Find_Data.
-    ''' </summary>
-    Public Declare Auto Function FindNextFile Lib "kernel32.dll" Alias "FindNextFile" (ByVal hndFindFile As SafeFindHandle, <[In](), Out(), MarshalAs(UnmanagedType.LPStruct)> ByVal lpFindFileData As W32Find_Data) As Boolean
-
-    <DllImport("kernel32.dll", EntryPoint:="FindClose")> _
-    Public Function FindClose(ByVal handle As IntPtr) As Boolean
-    End Function
-
-    ''' <summary>
-    ''' The native call returns the length it needed when the buffer is too small, so the caller
-    ''' must size the StringBuilder at least as large as bufferSize.
-    ''' </summary>
-    Public Declare Unicode Function GetShortPathName Lib "kernel32.dll" Alias "GetShortPathNameW" (ByVal longPath As String, <MarshalAs(UnmanagedType.LPTStr)> ByVal ShortPath As StringBuilder, <MarshalAs(UnmanagedType.U4)> ByVal bufferSize As Integer) As Integer
 
     ''' <summary>
     ''' AddWhere funktion

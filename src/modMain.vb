@@ -6,16 +6,6 @@ Imports Microsoft.Win32
 
 Module modMain
 
-#Region "Function to call the api for reading "
-
-    ''' <summary>
-    ''' Used only by GetString to migrate the old ini file.
-    ''' </summary>
-    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" _
-      (ByVal lpApplicationName As String, ByVal lpSchlüsselName As String, ByVal lpDefault As String, _
-       ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
-
-#End Region
 
 #Region "Constant Values "
 

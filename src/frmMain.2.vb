@@ -1,4 +1,0 @@
-Partial Friend Class frmMain
-    Inherits System.Windows.Forms.Form
-
-End Class
