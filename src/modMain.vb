@@ -1430,7 +1430,7 @@ Module modMain
     Friend Function ExtractDir(ByVal tPath As String) As String
         Dim i As Integer
         For i = tPath.Length - 1 To 0 Step -1
-            If tPath(i) = "\" Then Exit For
+            If tPath(i) = "\" OrElse tPath(i) = "/" Then Exit For
         Next i
         Return tPath.Substring(0, i + 1)
     End Function
@@ -1464,9 +1464,9 @@ Module modMain
     End Function
 
     Friend Function GetFileName(ByVal tPath As String) As String
-        ' For example, "C:\A\b.d64" gives "b.d64". Without a backslash InStrRev is 0 and the whole
-        ' string is returned.
-        Return Right(tPath, Len(tPath) - InStrRev(tPath, "\"))
+        ' For example, "C:\A\b.d64" or "/A/b.d64" gives "b.d64". Without a separator InStrRev is 0
+        ' and the whole string is returned.
+        Return Right(tPath, Len(tPath) - Math.Max(InStrRev(tPath, "\"), InStrRev(tPath, "/")))
     End Function
 
     ''' <summary>
