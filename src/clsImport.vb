@@ -2894,7 +2894,7 @@ CheckLoadZipFile:
         ' running now.
         ProcessObj = New Process ' Process should be set before every start
         With ProcessObj
-            .StartInfo.WorkingDirectory = ExtractDir(tProgram)
+            .StartInfo.WorkingDirectory = ExtractDir(tProgram).Replace("\", IO.Path.DirectorySeparatorChar)
             .StartInfo.FileName = tProgram
             .StartInfo.Arguments = tArgs
             .StartInfo.WindowStyle = ProcessWindowStyle.Hidden

@@ -106,7 +106,7 @@ Partial Friend Class frmMain
                         If Category = FileCategory.Grafic Then
                             Try
                                 ClearImage()
-                                picPreview.Image = Image.FromFile(mtResultPath)
+                                picPreview.Image = Image.FromFile(mtResultPath.Replace("\", IO.Path.DirectorySeparatorChar))
                             Catch oEx As Exception
                                 MessageBox.Show("Error: " & oEx.Message, "LoadPicture", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
@@ -708,7 +708,7 @@ Ende:
 
         'start sidplayer
         With ActSidPlayer.StartProcess
-            .StartInfo.WorkingDirectory = ExtractDir(tPath)
+            .StartInfo.WorkingDirectory = ExtractDir(tPath).Replace("\", IO.Path.DirectorySeparatorChar)
             .StartInfo.FileName = tPath
 
             If ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3 Then
