@@ -33,8 +33,12 @@ Namespace SevenZip
 #Region "IArchiveExtractCallback Members"
 
         Private Function GetStream(index As UInteger, <MarshalAs(UnmanagedType.Interface)> ByRef outStream As ISequentialOutStream, askExtractMode As AskMode) As Integer Implements IArchiveExtractCallback.GetStream
-            ' Every request gets a wrapper around the same stream, whatever the index or mode.
-            ' Returning 0 signals success to 7-Zip.
+            ' Every extract request gets a wrapper around the same stream, whatever the index. Items a
+            ' solid archive only skips get none. Returning 0 signals success to 7-Zip.
+            If askExtractMode <> AskMode.kExtract Then
+                outStream = Nothing
+                Return 0
+            End If
             outStream = New OutStreamWrapper(stream, mStreamSize)
             Return 0
         End Function
