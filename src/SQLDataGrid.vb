@@ -762,10 +762,10 @@ Public Class SQLDataGrid : Inherits DataGridView
                         iImgCol = Columns.Add(New DataGridViewTextBoxColumn())
                     Case ColumnTypes.Link
                         Dim tLink As New DataGridViewLinkColumn
+                        iImgCol = Columns.Add(tLink)
                         tLink.Text = tField.Value.Caption
                         tLink.TrackVisitedState = False
                         tLink.DefaultCellStyle.SelectionForeColor = Color.White
-                        iImgCol = Columns.Add(tLink)
                     Case ColumnTypes.ImageAndText
                         iImgCol = Columns.Add(New DataGridViewTextBoxColumn())
                         With Columns(iImgCol)
@@ -789,7 +789,9 @@ Public Class SQLDataGrid : Inherits DataGridView
                     ' visible one, Columns(iUnvisibleCols), becomes the default sort column.
                     If iImgCol < iUnvisibleCols Then tField.Value.Hidden = HiddenMode.Allways
                     .Visible = tField.Value.Hidden = HiddenMode.None
-                    .Width = tField.Value.Width
+                    ' A width below the minimum (0 for a column without saved settings) gets the
+                    ' minimum.
+                    .Width = Math.Max(tField.Value.Width, .MinimumWidth)
                 End With
 
             Next
