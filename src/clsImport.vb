@@ -246,9 +246,9 @@ Public Class clsImport
                      .AddWithValue("@tImage", DBNull.Value)
 
                     If IsNothing(ActFile.BlocksFree) Then
-                        .AddWithValue("@iBlocksFree", DBNull.Value)
+                        .AddWithValue("@iBlocksfree", DBNull.Value)
                     Else
-                        .AddWithValue("@iBlocksFree", ActFile.BlocksFree)
+                        .AddWithValue("@iBlocksfree", ActFile.BlocksFree)
                     End If
                     ' tsChanged takes the file's own write time, which LoadFile compares to skip
                     ' unchanged files.
@@ -836,7 +836,8 @@ CheckC64Image:
             ' the archive path.
             Return ZipFile.Path
         Else
-            Return CreateZipTempFolder(ZipFile.OriginalZipFilePath, ZipFile.UnpackPath, ZipFile.Path)
+            ' A loose archive has no OriginalZipFilePath yet; its own path keys its folder.
+            Return CreateZipTempFolder(If(ZipFile.UnpackPath = "", ZipFile.Path, ZipFile.OriginalZipFilePath), ZipFile.UnpackPath, ZipFile.Path)
         End If
     End Function
 
@@ -871,15 +872,15 @@ CheckC64Image:
         Dim MsgStart As Boolean
         Dim bLoadCompleteZip As Boolean = False, bLoadZipFile As Boolean = False
         Dim ZipFileName As String = ActEntry.FileName
-        ' A null stream means the entry failed. Choose is 1-based, so StatusBarID 2 gives
-        ' "UnSupportedMethod" and 10 or more gives no text.
+        ' A null stream means the entry failed. Its result code picks the text (Choose is
+        ' 1-based, so code 1 gives "UnSupportedMethod"); 10 or more gives no text.
         If IsNothing(EntryStream) Then
             Dim sError As String = "", tFile As String = ZipFileName
             If ZipFile.Unpackpath <> "" Then
                 tFile = ZipFile.Unpackpath & "\" & tFile
             End If
-            If ZipFile.StatusBarID < 10 Then
-                sError = Choose(ZipFile.StatusBarID, "Ok", "UnSupportedMethod", "DataError", "CRCError", "Unavailable", "UnexpectedEnd", "DataAfterEnd", "IsNotArc", "HeadersError", "WrongPassword").ToString
+            If ActEntry.Result < 10 Then
+                sError = Choose(ActEntry.Result + 1, "Ok", "UnSupportedMethod", "DataError", "CRCError", "Unavailable", "UnexpectedEnd", "DataAfterEnd", "IsNotArc", "HeadersError", "WrongPassword").ToString
             End If
             ShowError("Fehler '@1' beim Entpacken: ", sError, ZipFile.OrgFilePath & "\" & tFile)
             Return

@@ -22,6 +22,7 @@ Public Class ArchiveFile
     Private BaseStream As Stream
     Private Archive As IInArchive
     Private CallBackError As Exception
+    Private LastIndex As Integer
 
     Private Declare Unicode Function LoadLibrary Lib "kernel32" Alias "LoadLibraryW" (ByVal fileName As String) As IntPtr
     Private Declare Ansi Function GetProcAddress Lib "kernel32" (ByVal handle As IntPtr, ByVal name As String) As IntPtr
@@ -114,7 +115,7 @@ Public Class ArchiveFile
     ''' <summary>
     ''' Hands every entry to CallBack: files with their unpacked data in a MemoryStream, empty files and
     ''' files over 1,500,000,000 bytes with an empty one (Entry.Extract writes those), folders not at
-    ''' all. A failed entry comes with a null stream and its OperationResult + 1 in StatusBarID.
+    ''' all. A failed entry comes with a null stream, its name and its OperationResult in Result.
     ''' Setting zipFileEntry.Cancel in the handler stops the extraction.
     ''' </summary>
     Public Sub ExtractToStream()
@@ -131,6 +132,7 @@ Public Class ArchiveFile
         Dim Callback As New SevenZip.ArchiveStreamsCallback(Sizes)
         AddHandler Callback.Seven7CallBack, AddressOf StreamCallBack
         CallBackError = Nothing
+        LastIndex = -1
         Archive.Extract(Nothing, &HFFFFFFFFUI, 0, Callback)
         RemoveHandler Callback.Seven7CallBack, AddressOf StreamCallBack
         ' An exception must not pass through the library; it stops the extraction and is thrown here.
@@ -140,13 +142,15 @@ Public Class ArchiveFile
     Private Sub StreamCallBack(ByRef Index As Integer, ByVal EntryStream As Stream)
         Try
             If Index >= 0 Then
+                LastIndex = Index
                 RaiseEvent CallBack(zipFileEntry, Entries(Index), EntryStream)
                 If zipFileEntry.Cancel Then Index = -1
             Else
-                Dim StatusBarID As Integer = zipFileEntry.StatusBarID
-                zipFileEntry.StatusBarID = 1 - Index
-                RaiseEvent CallBack(zipFileEntry, New SevenZip.Entry, Nothing)
-                zipFileEntry.StatusBarID = StatusBarID
+                ' The failed entry is the first file after the one handed over last (folders are
+                ' not handed over, an entry's data comes before its result).
+                Dim Failed As Integer = Entries.FindIndex(LastIndex + 1, Function(Item) Not Item.IsFolder)
+                If Failed >= 0 Then LastIndex = Failed
+                RaiseEvent CallBack(zipFileEntry, New SevenZip.Entry With {.FileName = If(Failed < 0, "", Entries(Failed).FileName), .Result = CType(-Index, OperationResult)}, Nothing)
             End If
         Catch ex As Exception
             CallBackError = ex
@@ -180,24 +184,25 @@ Public Class ArchiveFile
 
     ''' <summary>
     ''' For a .tar.gz: file is "X.TAR\DIR\NAME" (any case); the tar member DIR\NAME is written to
-    ''' destination\file. Returns False when the tar has no such member.
+    ''' destination\file. file "" writes every member, below destination\X.TAR. Returns False when
+    ''' nothing was written.
     ''' </summary>
     Public Function ExtractFileFromTarFile(ByVal file As String, ByVal destination As String) As Boolean
-        Dim Member As String = file.Substring(file.IndexOf("\"c) + 1)
+        Dim Member As String = file.Substring(file.IndexOf("\"c) + 1), Extracted As Boolean
         Using TarStream As New MemoryStream
             ExtractEntry(0, TarStream, Entries(0).Size)
             Using Tar As New ArchiveFile(TarStream, New SevenZip.MainZipFile With {.Unpackpath = "x.tar"}, LibraryPath)
                 For Each TarEntry As SevenZip.Entry In Tar.Entries
-                    If String.Compare(TarEntry.FileName, Member, True) = 0 Then
-                        Dim Target As String = destination & "\" & file
+                    If If(file = "", Not TarEntry.IsFolder, String.Compare(TarEntry.FileName, Member, True) = 0) Then
+                        Dim Target As String = destination & "\" & If(file = "", GetOnlyFileName(GetFileName(zipFileEntry.OrgFilePath)) & "\" & TarEntry.FileName, file)
                         Directory.CreateDirectory(Target.Substring(0, Target.LastIndexOf("\"c)))
                         TarEntry.Extract(Target, False)
-                        Return True
+                        Extracted = True
                     End If
                 Next
             End Using
         End Using
-        Return False
+        Return Extracted
     End Function
 
     ''' <summary>
@@ -226,6 +231,7 @@ Namespace SevenZip
         Public Property Size As ULong
         Public Property LastWriteTime As Date
         Friend IsFolder As Boolean
+        Friend Result As OperationResult
         Friend Index As UInteger
         Friend Archive As ArchiveFile
 
