@@ -69,8 +69,8 @@ Public Class frmDBUpdate
     End Sub
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
-        ' cmdOK has DialogResult Cancel, and the button assigns that to the form before Click is
-        ' raised. The handler overrides it: OK once the copy succeeded, otherwise None so the form
+        ' cmdOK and cmdCancel carry no DialogResult of their own: Mono closes a dialog as soon as a
+        ' button sets one. The handler sets OK once the copy succeeded, otherwise None so the form
         ' stays open.
         If mSucceded = True Then
             DialogResult = DialogResult.OK
@@ -513,7 +513,7 @@ Public Class frmDBUpdate
 
     End Sub
 
-    Private Sub frmDBUpdate_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated
+    Private Sub frmDBUpdate_Activated(sender As Object, e As EventArgs) Handles MyBase.Activated, Me.Shown
         ' From "4.0" on, the update starts on the first activation. A hidden Cancel button marks
         ' "not yet run". After a failure, Cancel is visible, so reactivation does not start it
         ' again.
