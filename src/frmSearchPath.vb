@@ -58,7 +58,7 @@ Public Class frmSearchPath
 
     End Sub
 
-    Private Sub frmSearchPath_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub frmSearchPath_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
 
         Static loaded As Boolean
         Dim i, ii As Integer
@@ -73,7 +73,8 @@ Public Class frmSearchPath
             NPath = ""
             SPath = ""
 
-            Path.Add(TranslateText("Alle"), 0)
+            ' "Alle" stays first; sorted with the paths it would follow those starting with "/".
+            cboLostPath.Items.Add(TranslateText("Alle"))
 
             For Each dRow As DataRow In dsLostPath.Tables(0).Rows
 
