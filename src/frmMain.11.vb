@@ -136,9 +136,9 @@ Partial Friend Class frmMain
 
     ''' <summary>
     ''' The database entry is removed for either delete choice, even when moving the file to the
-    ''' recycle bin failed.
+    ''' recycle bin failed. The item handles the click, so its disabled state guards the open database.
     ''' </summary>
-    Private Sub popDelete_Click(sender As System.Object, e As System.EventArgs) Handles popDeleteDB.Click
+    Private Sub popDelete_Click(sender As System.Object, e As System.EventArgs) Handles popDelete.Click
         Dim DeleteMode As Integer
 
         ' The value read here is written back after the dialog, so the setting keeps the value it
@@ -148,7 +148,8 @@ Partial Friend Class frmMain
             If Dlg.ShowDialog = DialogResult.OK Then
                 If Dlg.DeleteResult = DeleteModes.DeleteFromDBandPC Then
                     Try
-                        My.Computer.FileSystem.DeleteFile(mtDBPathToDelete, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                        ' Mono's three-argument overload deletes a folder of that name; this one deletes the file.
+                        My.Computer.FileSystem.DeleteFile(mtDBPathToDelete, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin, FileIO.UICancelOption.ThrowException)
                     Catch ex As Exception
                         MessageBox.Show(TranslateText("Datei: ") & mtDBPathToDelete & " -> " & ex.Message, TranslateText("Löschen"))
                     End Try
