@@ -27,7 +27,7 @@ Public Class DatabaseTests
                "INSERT INTO C64Files VALUES (11,'BRUCE LEE','BRUCE LEE','prg',0,80,NULL,'2010-05-01 12:00:00',NULL,3,NULL,NULL)")
 
         ' The user starts the copy with OK and closes the dialog with OK when it is done.
-        Answer("frmDBUpdate", Sub(f) ClickIfReady(DirectCast(f, frmDBUpdate).cmdOK))
+        Answer("frmDBUpdate", Function(f) ClickOK(DirectCast(f, frmDBUpdate)))
         Assert.True(UI(Function() CBool(CallPrivate(Main, "OpenDatabase", Folder & "Old.mdb"))))
 
         Dim NewDB As String = Folder & "Old.db"
@@ -50,7 +50,7 @@ Public Class DatabaseTests
                "INSERT INTO MainFiles (ID,tFileName,tType,tPath,tUnpackPath,iFileType) VALUES (1,'Bruce.prg','prg','C:\Games\Games.zip','Games\Bruce.prg',4)")
         UI(Function() CallPrivate(Main, "OpenDatabase", Current))
 
-        Answer("frmDBUpdate", Sub(f) ClickIfReady(DirectCast(f, frmDBUpdate).cmdOK))
+        Answer("frmDBUpdate", Function(f) ClickOK(DirectCast(f, frmDBUpdate)))
         Assert.True(UI(Function() CBool(CallPrivate(Main, "OpenDatabase", OldDB))))
         Assert.Equal("12:0", Query(OldDB, "Select iArchivType||':'||iFavorite From MainFiles"))
         Assert.Equal(GetVersion(), Query(OldDB, "Select mConfig From Config where tItem='Version' order by ID desc"))
@@ -71,10 +71,11 @@ Public Class DatabaseTests
 
         ' Löschen is disabled on the open database; a click on it must not offer the dialog.
         Dim Offered As Boolean = False
-        Answer("frmDeleteFiles", Sub(f)
+        Answer("frmDeleteFiles", Function(f)
                                      Offered = True
                                      DirectCast(f, frmDeleteFiles).cmdCancel.PerformClick()
-                                 End Sub, 2)
+                                     Return True
+                                 End Function, 2)
         UI(Sub()
                SideBarClick(Current, MouseButtons.Right)
                GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main.popDeleteDB, {EventArgs.Empty})
@@ -84,10 +85,11 @@ Public Class DatabaseTests
         Assert.False(Offered)
 
         ' Right click on the other database > Löschen, "DB + PC".
-        Answer("frmDeleteFiles", Sub(f)
+        Answer("frmDeleteFiles", Function(f)
                                      DirectCast(f, frmDeleteFiles).optDBandPC.Checked = True
                                      DirectCast(f, frmDeleteFiles).cmdOK.PerformClick()
-                                 End Sub)
+                                     Return True
+                                 End Function)
         UI(Sub()
                SideBarClick(Other, MouseButtons.Right)
                Main.popDelete.PerformClick()
@@ -113,22 +115,24 @@ Public Class DatabaseTests
 
         ' The user points frmSearchPath at the folder Hero.d64 moved to, then deletes the rest.
         Dim SearchedPath As String = Nothing
-        Answer("frmSearchPath", Sub(f)
+        Answer("frmSearchPath", Function(f)
                                     With DirectCast(f, frmSearchPath)
                                         SearchedPath = .cboLostPath.Text
                                         .lblNewPath.Text = Folder & "moved"
                                         .cmdOK.Enabled = True
                                         .cmdOK.PerformClick()
                                     End With
-                                End Sub)
+                                    Return True
+                                End Function)
         Dim Steps As New Queue(Of String)({"cmdRecoverPath", "cmdDelete", "cmdCancel"})
-        Answer("frmProcess", Sub(f)
+        Answer("frmProcess", Function(f)
                                  Dim Dialog As frmProcess = DirectCast(f, frmProcess)
                                  ' A finished run leaves OK on the cancel button.
-                                 If Dialog.cmdCancel.Text = TranslateText("OK") AndAlso Steps.Count > 0 Then
+                                 If Dialog.cmdCancel.Text = TranslateText("OK") Then
                                      DirectCast(Dialog.Controls.Find(Steps.Dequeue, True)(0), Button).PerformClick()
                                  End If
-                             End Sub)
+                                 Return Steps.Count = 0
+                             End Function)
         UI(Sub() CallPrivate(Main, "DoCommand", "CHECKDB"))
 
         Assert.Empty(Steps)
@@ -176,33 +180,12 @@ Public Class DatabaseTests
     End Function
 
     ''' <summary>
-    ''' Plays the user on a dialog the program shows modally: while it is open, Act runs on the
-    ''' program's thread every 200 ms.
+    ''' Clicks the dialog's OK once it can be clicked; True when that closed the dialog with OK.
     ''' </summary>
-    Private Shared Sub Answer(FormName As String, Act As Action(Of Form), Optional Seconds As Integer = 60)
-        Dim Player As New Thread(Sub()
-                                     Dim Until As Date = Now.AddSeconds(Seconds)
-                                     Do While OpenForm(FormName) Is Nothing
-                                         If Now > Until Then Exit Sub
-                                         Thread.Sleep(50)
-                                     Loop
-                                     Do
-                                         Dim Dialog As Form = OpenForm(FormName)
-                                         If Dialog Is Nothing Then Exit Do
-                                         Try
-                                             If Dialog.Visible Then Dialog.Invoke(Sub() Act(Dialog))
-                                         Catch ex As Exception When TypeOf ex Is ObjectDisposedException OrElse TypeOf ex Is InvalidOperationException
-                                         End Try
-                                         Thread.Sleep(200)
-                                     Loop
-                                 End Sub)
-        Player.IsBackground = True
-        Player.Start()
-    End Sub
-
-    Private Shared Sub ClickIfReady(Button As Button)
-        If Button.Visible AndAlso Button.Enabled Then Button.PerformClick()
-    End Sub
+    Private Shared Function ClickOK(Dialog As frmDBUpdate) As Boolean
+        If Dialog.cmdOK.Visible AndAlso Dialog.cmdOK.Enabled Then Dialog.cmdOK.PerformClick()
+        Return Dialog.DialogResult = DialogResult.OK
+    End Function
 
     Private Shared Sub SideBarClick(DBPath As String, MouseButton As MouseButtons)
         CallPrivate(Main, "SideBar_Click", Main.SideBar, New SideBarEventArgs(Main.SideBar.Groups(GetViewText(View.Database)).Buttons(DBPath), MouseButton, 10, 10))
@@ -215,3 +198,42 @@ Public Class DatabaseTests
 #End Region
 
 End Class
+
+Friend Module DialogPlayer
+
+    ''' <summary>
+    ''' Plays the user on a dialog the program shows modally: while it is shown, Act runs on the
+    ''' program's thread every 200 ms until it returns True (its part done). Gives up when the
+    ''' dialog is not shown within Seconds.
+    ''' </summary>
+    Public Sub Answer(FormName As String, Act As Func(Of Form, Boolean), Optional Seconds As Integer = 60)
+        Dim Player As New Thread(Sub()
+                                     Dim Until As Date = Now.AddSeconds(Seconds), Seen As Boolean = False
+                                     Do
+                                         ' Once seen, a closed dialog or a hidden one kept for the next call ends the play.
+                                         Dim Dialog As Form = OpenForm(FormName)
+                                         Dim Shown As Boolean = Dialog IsNot Nothing AndAlso Dialog.Visible
+                                         If If(Seen, Not Shown, Now > Until) Then Exit Do
+                                         If Shown AndAlso Not Seen Then
+                                             ' Mono reports it visible before its Load and VisibleChanged have run.
+                                             Seen = True
+                                             Thread.Sleep(300)
+                                         ElseIf Shown Then
+                                             Try
+                                                 If CBool(Dialog.Invoke(Function() Act(Dialog))) Then Exit Do
+                                             Catch ex As Exception When TypeOf ex Is ObjectDisposedException OrElse TypeOf ex Is InvalidOperationException
+                                             Catch ex As Exception
+                                                 ' A failed step closes the dialog, so the test goes on to fail on its checks.
+                                                 Console.WriteLine(FormName & ": " & ex.ToString)
+                                                 Dialog.Invoke(Sub() Dialog.Close())
+                                                 Exit Do
+                                             End Try
+                                         End If
+                                         Thread.Sleep(If(Seen, 200, 50))
+                                     Loop
+                                 End Sub)
+        Player.IsBackground = True
+        Player.Start()
+    End Sub
+
+End Module
