@@ -88,6 +88,8 @@ Public Class clsImport
             If mDBConnectString <> "" AndAlso mDBConnectString <> value AndAlso Not IsNothing(mDBConnection) Then
                 mDBConnection.Close()
                 mDBConnection.Dispose()
+                ' AddFile opens a new one for the new database.
+                mDBConnection = Nothing
             End If
             mDBConnectString = value
 
