@@ -191,15 +191,18 @@ Public Class DatabaseTests
         CallPrivate(Main, "SideBar_Click", Main.SideBar, New SideBarEventArgs(Main.SideBar.Groups(GetViewText(View.Database)).Buttons(DBPath), MouseButton, 10, 10))
     End Sub
 
-    Private Shared Function Member(Of T)(Name As String) As T
-        Return DirectCast(GetType(frmMain).GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), T)
-    End Function
-
 #End Region
 
 End Class
 
 Friend Module DialogPlayer
+
+    ''' <summary>
+    ''' A Private WithEvents member of the main window, e.g. its lists.
+    ''' </summary>
+    Public Function Member(Of T)(Name As String) As T
+        Return DirectCast(GetType(frmMain).GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), T)
+    End Function
 
     ''' <summary>
     ''' Plays the user on a dialog the program shows modally: while it is shown, Act runs on the

@@ -229,8 +229,4 @@ Public Class OptionsTests
         Assert.Equal("Datei", UI(Function() Main.mnuFile.Text))
     End Sub
 
-    Private Shared Function Member(Of T)(Name As String) As T
-        Return DirectCast(GetType(frmMain).GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), T)
-    End Function
-
 End Class
