@@ -404,7 +404,7 @@ Partial Friend Class frmMain
                         End If
 
                         ' Launches the file through its Windows association.
-                        Process.Start(MainFile)
+                        If Environment.OSVersion.Platform = PlatformID.Win32NT Then Process.Start(MainFile) Else Process.Start("xdg-open", """" & MainFile.Replace("\", "/") & """")
                     ElseIf mtDateiarg = "Notepad.exe" OrElse FileExistsMsg(mtDateiarg, TranslateText("Start")) Then
                         'Parameterauswertung
                         Me.Cursor = Cursors.WaitCursor
@@ -481,13 +481,13 @@ Partial Friend Class frmMain
                                                 mtReplace = ""
                                             End If
 
-                                        Case "FILEPATH"
+                                        Case "FILEPATH", "PATH_ONLY"
                                             ' FILEPATH is put back unchanged on purpose. It is
                                             ' only replaced after the temp-file step, so the
                                             ' command line gets the final file path. The history
                                             ' string is taken before that, so it keeps the
                                             ' placeholder.
-                                            mtReplace = "<$FILEPATH$>"
+                                            mtReplace = "<$" & ParamVar & "$>"
 
                                         Case "INPUT"
                                             'Auswahlfenster anzeigen
@@ -530,10 +530,11 @@ Partial Friend Class frmMain
 
                                 'Parametervariable entfernen und durch den Ersetzungsinhalt ersetzen dabei aber nie den Index erhöhen
                                 mtParams = Replace(mtParams, Mid(mtParams, Pos, PosEnd - Pos + 2), mtReplace, 1)
-                                ' Only the first occurrence of the token text is replaced. Pos
-                                ' then moves one character past the token start, so a FILEPATH
-                                ' token left in place is not found again.
-                                Pos += 1
+                                ' Every occurrence of the token text is replaced. Pos moves one
+                                ' character past the token start only when text stayed there (a
+                                ' FILEPATH token left in place), so a token right after an emptied
+                                ' one is still found.
+                                If mtReplace <> "" Then Pos += 1
                             End While
 
                             If mfStop Then Exit For
@@ -557,6 +558,7 @@ Partial Friend Class frmMain
 
                             'Dateiname im Commandstring wird immer ModulID.Index
                             mtParamDateiStart = Replace(mtParamDateiStart, "<$FILEPATH$>", MainFile, 1)
+                            mtParamDateiStart = Replace(mtParamDateiStart, "<$PATH_ONLY$>", ExtractDir(MainFile).TrimEnd("\"c, "/"c), 1)
 
                             If gEmulList(iEmulID).EmulType = Emutype.SIDPLAYER Then
                                 'Sid-Startaufruf kann nicht doppelt gestartet werden, da nur 1 Instanz unterstützt wird
