@@ -95,7 +95,7 @@ Public Class frmWelcome
         With cboEmus
             For i As Integer = 0 To EmuNames.Length - 1
                 Select Case i
-                    Case Emutype.OTHERS, Emutype.VID, Emutype.TED
+                    Case Emutype.OTHERS, Emutype.SIDPLAYER, Emutype.VID, Emutype.TED
                     Case Else
                         .Items.Add(EmuNames(i))
                         ' VICE is preselected, so closing without a choice keeps it as the
