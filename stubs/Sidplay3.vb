@@ -2,13 +2,15 @@
 ' "-console [-hide] ""<sid>"" -o<tune>" (play), "-console [-hide] ""<sid>"" -p" (pause) and "... -s" (stop).
 ' No sound: each call answers on its standard output what C64Archiv reads and ends. Play gives
 ' @InitTune<n> and @Start, with the tune from -o when the SID header counts it, else the header's start
-' tune; -p gives @Pause, -s gives @Stop. A file that is no PSID/RSID is an error (exit code 1).
+' tune; -p gives @Pause, -s gives @Stop. A file that is no PSID/RSID is an error (exit code 1). Each call
+' is recorded in the stand-ins' log.
 Imports System.IO
 
 Module Sidplay3
 
     Function Run(args As String()) As Integer
         Dim SidPath As String = "", Tune As Integer = 0
+        Record("Sidplay3", "", args)
         For Each Arg As String In args
             Select Case True
                 Case Arg = "-s"
