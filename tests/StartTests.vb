@@ -99,8 +99,9 @@ Public Class StartTests
     <Fact> Public Sub ParametersExpandByTheirRules()
         Dim Ccs As strEmu = AddEmulator(Emutype.CCS), Vice As strEmu = AddEmulator(Emutype.VICE)
         Try
-            ' CCS counts files from 0; <$path_only$> is the file's folder; "$" and "_" become "*".
-            Assert.EndsWith(vbTab & Folder & "games.d64,2 " & Folder.TrimEnd("/"c) & " menu* -console",
+            ' CCS counts files from 0; <$path_only$> is the file's folder; "$" and "_" become "*"; a hidden
+            ' SID player makes <$VSID_Console$> "-console".
+            Assert.EndsWith(vbTab & Folder & "games.d64,2 " & Folder.TrimEnd("/"c) & " menu*" & If(GetBoolConfig("HideSideplayer"), " -console", ""),
                             StartWith(Ccs, 3, """<$filepath$>,<$c64fileindex$>""", """<$path_only$>""", "<$C64FileName$>", "<$VSID_Console$>"))
             ' VICE counts from 1, the first entry has no name, <$ShowWindow$> drops a later -console.
             Assert.Equal("x64" & vbTab & vbTab & "1", StartWith(Vice, 1, "<$C64FileIndex$>", "<$C64FileName$>", "<$ShowWindow$><$VSID_Console$>"))
