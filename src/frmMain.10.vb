@@ -613,8 +613,8 @@ Partial Friend Class frmMain
                                     End With
                                 End If
                             Else
-                                'verwendeter Emulator
-                                Process.Start(mtDateiarg, mtParamDateiStart)
+                                'verwendeter Emulator; the paths in its parameters in the system's form
+                                Process.Start(mtDateiarg, mtParamDateiStart.Replace("\", IO.Path.DirectorySeparatorChar))
                             End If
                         End If
                     Else
