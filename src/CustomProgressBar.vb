@@ -18,7 +18,8 @@ Public Class myCustomProgressBar
 
     Public Overrides Property Text As String
         Get
-            Return _Text
+            ' Never Nothing: Mono makes the bar's window with this text and refuses Nothing.
+            Return If(_Text, "")
         End Get
         Set(value As String)
             _Text = value
@@ -30,7 +31,9 @@ Public Class myCustomProgressBar
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
         PaintText()
-        Me.Refresh()
+        ' Mono paints the bar itself and calls this; a Refresh here would paint again at once,
+        ' without end.
+        MyBase.OnPaint(e)
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)

@@ -47,6 +47,22 @@ Public Class SQLDataGrid : Inherits DataGridView
     Private mSortOrder As SortOrder = SortOrder.Ascending
     Friend ListCache As Cache
     Public Shadows Property SelectedRows As New SelectedRowClass(Me)
+
+    ''' <summary>
+    ''' A cell by column name; the name matches without regard to case as on Windows, where the
+    ''' code's names (e.g. "iFiletype") differ in case from the SQL's ("iFileType"); Mono matches
+    ''' exactly.
+    ''' </summary>
+    Default Public Overloads ReadOnly Property Item(ByVal columnName As String, ByVal rowIndex As Integer) As DataGridViewCell
+        Get
+            Return MyBase.Item(ColumnIndex(columnName), rowIndex)
+        End Get
+    End Property
+
+    Friend Function ColumnIndex(ByVal columnName As String) As Integer
+        Return Columns.Cast(Of DataGridViewColumn).First(Function(Column) String.Equals(Column.Name, columnName, StringComparison.OrdinalIgnoreCase)).Index
+    End Function
+
     Private WithEvents BGW As New BackgroundWorker() With {.WorkerSupportsCancellation = True}
     Private WithEvents VScroll As New VScrollBar
     Private WithEvents TopButton As New Button With {.Height = 17, .Text = "", .FlatStyle = FlatStyle.Flat, .BackColor = SystemColors.Control}
@@ -461,7 +477,7 @@ Public Class SQLDataGrid : Inherits DataGridView
             Get
                 ' Reading a cell may load a page from the database when the row is outside both
                 ' cached pages.
-                Return m_DGV.ListCache.RetrieveElement(DataRow, m_DGV.Columns(DataColumn).Index)
+                Return m_DGV.ListCache.RetrieveElement(DataRow, m_DGV.ColumnIndex(DataColumn))
             End Get
         End Property
     End Class
@@ -1207,7 +1223,7 @@ Public Class SQLDataGrid : Inherits DataGridView
     End Sub
 
     Public Function GetCacheValue(ByVal GridRowIndex As Integer, ByVal ColumnName As String) As String
-        Dim iCol As Integer = Columns(ColumnName).Index
+        Dim iCol As Integer = ColumnIndex(ColumnName)
         Dim i As Integer = GetDataRowIndex(GridRowIndex)
         Dim zValue As String = ListCache.RetrieveElement(i, iCol)
         Return zValue

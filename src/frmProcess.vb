@@ -872,9 +872,10 @@ Public Class frmProcess
 
   End Sub
 
-  Private Sub frmProcess_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+  Private Sub frmProcess_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
 
-    ' Activated fires whenever the form regains focus. This flag keeps the job from starting more
+    ' Activated fires whenever the form regains focus; Shown fires once, also where no window
+    ' manager activates the form (X without one). This flag keeps the job from starting more
     ' than once.
     If mfActivated = False Then 'Wird nur einmal ausgeführt
       mfActivated = True
@@ -987,7 +988,9 @@ Public Class frmProcess
   Private Sub frmProcess_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
     miSelectedRow = -1
-    SetWindowPos(Me, False)
+    ' The two actions that shrink the window keep no place of their own, as FormClosing saves none
+    ' for them; registered first, their small size would be every later dialog's.
+    If Params.Action <> Actions.Action_DeleteTempPath AndAlso Params.Action <> Actions.Action_CopyToClipboard Then SetWindowPos(Me, False)
     With dvResult
 
       ' Without this, a null image cell would show the default missing-image glyph. Text-only rows
