@@ -232,11 +232,11 @@ Partial Friend Class frmMain
             ' backslash. Example: item 0 "C:\Games\Disk\" gives "1: Disk", a tab, then " -
             ' (C:\Games\Disk\)". "C:\" gives an empty name.
             tIndex = DirPath.Length
-            If DirPath.EndsWith("\") Then tIndex -= 1
+            If DirPath.EndsWith("\") OrElse DirPath.EndsWith("/") Then tIndex -= 1
             Do While tIndex > 0
                 tIndex -= 1
                 Select Case DirPath.Chars(tIndex).ToString
-                    Case "\", ":"
+                    Case "\", ":", "/"
                         Exit Do
                     Case Else
                         'Insert from left to right

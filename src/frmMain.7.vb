@@ -118,6 +118,13 @@ Partial Class frmMain
         ImportDropDown = New ToolStripDropDown
         tbImportFile.DropDown = ImportDropDown
         tbImportFolder.DropDown = ImportDropDown
+        ' Mono neither gives the dropdown to the button opening it nor hands its clicks on to that
+        ' button's DropDownItemClicked, as Windows does; here both are done by hand.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then
+            AddHandler tbImportFile.DropDownOpening, Sub() ImportDropDown.OwnerItem = tbImportFile
+            AddHandler tbImportFolder.DropDownOpening, Sub() ImportDropDown.OwnerItem = tbImportFolder
+            AddHandler ImportDropDown.ItemClicked, Sub(s, e) If ImportDropDown.OwnerItem Is tbImportFile Then tbImportFile_DropDownItemClicked(s, e) Else tbImportFolder_DropDownItemClicked(s, e)
+        End If
 
         Me.SideBar.BeginUpdate()
 

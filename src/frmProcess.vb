@@ -1217,7 +1217,7 @@ Public Class frmProcess
         If CBool(W32FindData.dwFileAttributes And 16) Then
           '-- Unterverzeichnisse
           If W32FindData.cFileName.StartsWith(".") = False Then
-            ImportPath(sRoot & W32FindData.cFileName & "\")
+            ImportPath(sRoot & W32FindData.cFileName & IO.Path.DirectorySeparatorChar)
           End If
         Else
           searchInfo = New FileSearchInfo(W32FindData.DirectoryName & W32FindData.cFileName, W32FindData.cFileName, "")

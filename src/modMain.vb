@@ -1508,10 +1508,10 @@ Module modMain
 
     ''' <summary>
     ''' The path concatenations in Main rely on the trailing backslash added here, e.g. "C:\App"
-    ''' becomes "C:\App\".
+    ''' becomes "C:\App\"; a path ending in "/" (Linux, "/home/App/") is left as it is.
     ''' </summary>
     Public Function QualifyPath(ByVal sPath As String) As String
-        If Not sPath.EndsWith("\") Then sPath &= "\"
+        If Not sPath.EndsWith("\") AndAlso Not sPath.EndsWith("/") Then sPath &= "\"
         Return sPath
     End Function
 #End Region
