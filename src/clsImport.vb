@@ -1180,8 +1180,9 @@ CheckLoadZipFile:
         For Index = 0 To Dateien.Length - 1
             ' Parts without an archive extension, such as plain folders, only grow
             ' lGlobalUnpackPath. They are extracted together with the next file in a single 7z
-            ' call, for example "FOLDER\X.D64".
-            TempFilePath = Dateien(Index).ToUpper
+            ' call, for example "FOLDER\X.D64". The names keep their case, in which the file
+            ' extracted is found where file names are case-sensitive.
+            TempFilePath = Dateien(Index)
             If Index = 0 Then
                 OrgFilePath = OriginalZipFilePath
             Else

@@ -1754,6 +1754,8 @@ Public Class frmProcess
                               ImportMods.CheckExtensions Or ImportMods.DoNotImportAllByte00Units
 
               fInfo = FileIO.FileSystem.GetFileInfo(tFileInfo.Path)
+              ' Each file starts from empty info, or it would take over the last one's directory.
+              ImportInfo = New FileSearchInfo
               ImportInfo.Path = tFileInfo.Path
               ImportInfo.UnpackPath = ""
               ImportInfo.FileLen = fInfo.Length
