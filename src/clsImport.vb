@@ -18,8 +18,8 @@ Public Class clsImport
     ''' </summary>
     Public mCancel As Boolean ' for cancel import
     ''' <summary>
-    ''' When non-empty, AddFile only raises a message and writes nothing, and MakeTransaction rolls
-    ''' back instead of committing.
+    ''' When non-empty, AddFile writes nothing and only reports files whose C64 directory holds a
+    ''' program name containing it (any case), and MakeTransaction rolls back instead of committing.
     ''' </summary>
     Public SearchString As String = "" ' wenn vorhanden, dann werden nur die Treffer in der DB gesucht
     ''' <summary>
@@ -184,7 +184,7 @@ Public Class clsImport
         AddC64Image = IsDiscTyp(ActFile.FileTyp)
         ' Search mode: no connection is opened and nothing is written.
         If SearchString <> "" Then
-            RaiseEvent ImportMessage(New ImportMsgEvent(ActFile.FileName, ActFile.FileTyp, ImportMessageTyp.Msg_File))
+            If Not IsNothing(ActFile.C64List) AndAlso ActFile.C64List.Exists(Function(Prog) Prog.sName.ToUpper.Contains(SearchString.ToUpper)) Then RaiseEvent ImportMessage(New ImportMsgEvent(GetActPath(ActFile), ActFile.FileTyp, ImportMessageTyp.Msg_File))
             Return
         End If
         Try

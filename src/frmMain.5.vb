@@ -429,6 +429,8 @@ Partial Friend Class frmMain
                 Call ImportFiles(Config("ImportFolder").Value, Actions.Action_ImportFolder)
             Case "IMPORTFILE"
                 Call ImportFiles(Config("ImportFolder").Value, Actions.Action_ImportFile)
+            Case "SEARCHPRG"
+                Call ImportFiles(Config("ImportFolder").Value, Actions.Action_SearchPrg)
             Case "INFO"
                 Dim infoForm As New frmInfo
                 My.Forms.frmInfo.ShowDialog(Me)

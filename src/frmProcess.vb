@@ -84,6 +84,17 @@ Public Class frmProcess
     CancelProcess()
   End Sub
 
+  ''' <summary>
+  ''' Starts the search for the program name typed; an empty name would import instead, so it is
+  ''' not started.
+  ''' </summary>
+  Private Sub cmdStartSearch_Click(sender As Object, e As EventArgs) Handles cmdStartSearch.Click
+    If txtSearch.Text.Trim = "" OrElse BGW.IsBusy Then Exit Sub
+    grpSearch.Enabled = False
+    Timer1.Start()
+    BGW.RunWorkerAsync(txtSearch.Text.Trim)
+  End Sub
+
   Private Sub cmdDelete_Click(sender As Object, e As EventArgs) Handles cmdDelete.Click
 
     If MessageBox.Show(TranslateText("Anzahl der zu löschenden Dateien: ") + mNotFound.ToString, TranslateText("Löschen"),
@@ -916,7 +927,7 @@ Public Class frmProcess
           End If
 
         Case Actions.Action_SearchPrg
-          SearchOptions = ImportMods.RefreshExistingFiles Or ImportMods.RefreshExistingZIPFiles Or ImportMods.FirstFileImport Or ImportMods.LastFileImport
+          SearchOptions = ImportMods.RefreshExistingFiles Or ImportMods.RefreshExistingZIPFiles Or ImportMods.FirstFileImport Or ImportMods.LastFileImport Or ImportMods.NoDateCheck
           txtSearch.Focus()
           ' Exit Sub leaves the timer and worker idle for this action. The search waits for the
           ' input in grpSearch.
@@ -1257,6 +1268,7 @@ Public Class frmProcess
 
       Case Actions.Action_ImportFolder, Actions.Action_SearchPrg
         Params.FileManager.InitImport(Params.Path)
+        If Params.Action = Actions.Action_SearchPrg Then Params.FileManager.SearchString = e.Argument.ToString
         ImportMessages(New ImportMsgEvent(TranslateText("Bitte haben Sie einen Moment Geduld..."), 0, ImportMessageTyp.Msg_Text))
         CountImportFolder(Params.Path)
         ImportMessages(New ImportMsgEvent(mFilesSearched.ToString, 0, ImportMessageTyp.Msg_Prog_Start))
