@@ -1498,10 +1498,11 @@ CheckLoadZipFile:
         End If
     End Function
     ''' <summary>
-    ''' No leading zeros: 130 gives "10000010", and 2 gives "10".
+    ''' Eight digits, so that the first is the "closed" bit: 130 gives "10000010", and 2 gives
+    ''' "00000010".
     ''' </summary>
     Private Function convDecToBin(ByVal curNumber As Integer) As String
-        convDecToBin = Convert.ToString(curNumber, 2)
+        convDecToBin = Convert.ToString(curNumber, 2).PadLeft(8, "0"c)
     End Function
 
     Public Sub CountFiles()
@@ -2457,16 +2458,12 @@ CheckLoadZipFile:
                     iStart(i) = abc(74 + (i * 32)) * 256 * 256 + iStart(i)
                     iStart(i) = abc(75 + (i * 32)) * 256 * 256 * 256 + iStart(i)
                     ProgNames(i) = ""
-                    ' Same file-order ranking as in ExtractPRG, and the sentinel slot at
-                    ' FilesInDir ends the last entry at the file length.
-                    iEnd(i) = i
+                    ' iEnd(i) is the entry's rank in file order: the new entry counts the
+                    ' earlier ones before it and moves those after it up one. The sentinel slot
+                    ' at FilesInDir ends the last entry at the file length.
+                    iEnd(i) = 0
                     For Z = 0 To i - 1
-                        If iStart(Z) > iStart(i) Then
-                            iEnd(i) = iEnd(Z)
-                            iEnd(Z) = i
-                            Exit For
-                        End If
-
+                        If iStart(Z) > iStart(i) Then iEnd(Z) += 1 Else iEnd(i) += 1
                     Next
                     For Z = 80 + (i * 32) To (80 + (i * 32)) + 15
                         ReadByte = abc(Z)
