@@ -18,8 +18,8 @@ Public Class clsImport
     ''' </summary>
     Public mCancel As Boolean ' for cancel import
     ''' <summary>
-    ''' When non-empty, AddFile only raises a message and writes nothing, and MakeTransaction rolls
-    ''' back instead of committing.
+    ''' When non-empty, AddFile writes nothing and only reports files whose C64 directory holds a
+    ''' program name containing it (any case), and MakeTransaction rolls back instead of committing.
     ''' </summary>
     Public SearchString As String = "" ' wenn vorhanden, dann werden nur die Treffer in der DB gesucht
     ''' <summary>
@@ -186,7 +186,7 @@ Public Class clsImport
         AddC64Image = IsDiscTyp(ActFile.FileTyp)
         ' Search mode: no connection is opened and nothing is written.
         If SearchString <> "" Then
-            RaiseEvent ImportMessage(New ImportMsgEvent(ActFile.FileName, ActFile.FileTyp, ImportMessageTyp.Msg_File))
+            If Not IsNothing(ActFile.C64List) AndAlso ActFile.C64List.Exists(Function(Prog) Prog.sName.ToUpper.Contains(SearchString.ToUpper)) Then RaiseEvent ImportMessage(New ImportMsgEvent(GetActPath(ActFile), ActFile.FileTyp, ImportMessageTyp.Msg_File))
             Return
         End If
         Try
@@ -1183,8 +1183,9 @@ CheckLoadZipFile:
         For Index = 0 To Dateien.Length - 1
             ' Parts without an archive extension, such as plain folders, only grow
             ' lGlobalUnpackPath. They are extracted together with the next file in a single 7z
-            ' call, for example "FOLDER\X.D64".
-            TempFilePath = Dateien(Index).ToUpper
+            ' call, for example "FOLDER\X.D64". The names keep their case, in which the file
+            ' extracted is found where file names are case-sensitive.
+            TempFilePath = Dateien(Index)
             If Index = 0 Then
                 OrgFilePath = OriginalZipFilePath
             Else
@@ -1500,10 +1501,11 @@ CheckLoadZipFile:
         End If
     End Function
     ''' <summary>
-    ''' No leading zeros: 130 gives "10000010", and 2 gives "10".
+    ''' Eight digits, so that the first is the "closed" bit: 130 gives "10000010", and 2 gives
+    ''' "00000010".
     ''' </summary>
     Private Function convDecToBin(ByVal curNumber As Integer) As String
-        convDecToBin = Convert.ToString(curNumber, 2)
+        convDecToBin = Convert.ToString(curNumber, 2).PadLeft(8, "0"c)
     End Function
 
     Public Sub CountFiles()
@@ -2459,16 +2461,12 @@ CheckLoadZipFile:
                     iStart(i) = abc(74 + (i * 32)) * 256 * 256 + iStart(i)
                     iStart(i) = abc(75 + (i * 32)) * 256 * 256 * 256 + iStart(i)
                     ProgNames(i) = ""
-                    ' Same file-order ranking as in ExtractPRG, and the sentinel slot at
-                    ' FilesInDir ends the last entry at the file length.
-                    iEnd(i) = i
+                    ' iEnd(i) is the entry's rank in file order: the new entry counts the
+                    ' earlier ones before it and moves those after it up one. The sentinel slot
+                    ' at FilesInDir ends the last entry at the file length.
+                    iEnd(i) = 0
                     For Z = 0 To i - 1
-                        If iStart(Z) > iStart(i) Then
-                            iEnd(i) = iEnd(Z)
-                            iEnd(Z) = i
-                            Exit For
-                        End If
-
+                        If iStart(Z) > iStart(i) Then iEnd(Z) += 1 Else iEnd(i) += 1
                     Next
                     For Z = 80 + (i * 32) To (80 + (i * 32)) + 15
                         ReadByte = abc(Z)

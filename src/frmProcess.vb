@@ -84,6 +84,17 @@ Public Class frmProcess
     CancelProcess()
   End Sub
 
+  ''' <summary>
+  ''' Starts the search for the program name typed; an empty name would import instead, so it is
+  ''' not started.
+  ''' </summary>
+  Private Sub cmdStartSearch_Click(sender As Object, e As EventArgs) Handles cmdStartSearch.Click
+    If txtSearch.Text.Trim = "" OrElse BGW.IsBusy Then Exit Sub
+    grpSearch.Enabled = False
+    Timer1.Start()
+    BGW.RunWorkerAsync(txtSearch.Text.Trim)
+  End Sub
+
   Private Sub cmdDelete_Click(sender As Object, e As EventArgs) Handles cmdDelete.Click
 
     If MessageBox.Show(TranslateText("Anzahl der zu löschenden Dateien: ") + mNotFound.ToString, TranslateText("Löschen"),
@@ -915,7 +926,7 @@ Public Class frmProcess
           End If
 
         Case Actions.Action_SearchPrg
-          SearchOptions = ImportMods.RefreshExistingFiles Or ImportMods.RefreshExistingZIPFiles Or ImportMods.FirstFileImport Or ImportMods.LastFileImport
+          SearchOptions = ImportMods.RefreshExistingFiles Or ImportMods.RefreshExistingZIPFiles Or ImportMods.FirstFileImport Or ImportMods.LastFileImport Or ImportMods.NoDateCheck
           txtSearch.Focus()
           ' Exit Sub leaves the timer and worker idle for this action. The search waits for the
           ' input in grpSearch.
@@ -987,7 +998,9 @@ Public Class frmProcess
   Private Sub frmProcess_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
     miSelectedRow = -1
-    SetWindowPos(Me, False)
+    ' The two actions that shrink the window keep no place of their own, as FormClosing saves none
+    ' for them; registered first, their small size would be every later dialog's.
+    If Params.Action <> Actions.Action_DeleteTempPath AndAlso Params.Action <> Actions.Action_CopyToClipboard Then SetWindowPos(Me, False)
     With dvResult
 
       ' Without this, a null image cell would show the default missing-image glyph. Text-only rows
@@ -1214,7 +1227,7 @@ Public Class frmProcess
         If CBool(W32FindData.dwFileAttributes And 16) Then
           '-- Unterverzeichnisse
           If W32FindData.cFileName.StartsWith(".") = False Then
-            ImportPath(sRoot & W32FindData.cFileName & "\")
+            ImportPath(sRoot & W32FindData.cFileName & IO.Path.DirectorySeparatorChar)
           End If
         Else
           searchInfo = New FileSearchInfo(W32FindData.DirectoryName & W32FindData.cFileName, W32FindData.cFileName, "")
@@ -1254,6 +1267,7 @@ Public Class frmProcess
 
       Case Actions.Action_ImportFolder, Actions.Action_SearchPrg
         Params.FileManager.InitImport(Params.Path)
+        If Params.Action = Actions.Action_SearchPrg Then Params.FileManager.SearchString = e.Argument.ToString
         ImportMessages(New ImportMsgEvent(TranslateText("Bitte haben Sie einen Moment Geduld..."), 0, ImportMessageTyp.Msg_Text))
         CountImportFolder(Params.Path)
         ImportMessages(New ImportMsgEvent(mFilesSearched.ToString, 0, ImportMessageTyp.Msg_Prog_Start))
@@ -1751,6 +1765,8 @@ Public Class frmProcess
                               ImportMods.CheckExtensions Or ImportMods.DoNotImportAllByte00Units
 
               fInfo = FileIO.FileSystem.GetFileInfo(tFileInfo.Path)
+              ' Each file starts from empty info, or it would take over the last one's directory.
+              ImportInfo = New FileSearchInfo
               ImportInfo.Path = tFileInfo.Path
               ImportInfo.UnpackPath = ""
               ImportInfo.FileLen = fInfo.Length
