@@ -246,9 +246,9 @@ Public Class clsImport
                      .AddWithValue("@tImage", DBNull.Value)
 
                     If IsNothing(ActFile.BlocksFree) Then
-                        .AddWithValue("@iBlocksFree", DBNull.Value)
+                        .AddWithValue("@iBlocksfree", DBNull.Value)
                     Else
-                        .AddWithValue("@iBlocksFree", ActFile.BlocksFree)
+                        .AddWithValue("@iBlocksfree", ActFile.BlocksFree)
                     End If
                     ' tsChanged takes the file's own write time, which LoadFile compares to skip
                     ' unchanged files.

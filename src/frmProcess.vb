@@ -872,10 +872,10 @@ Public Class frmProcess
 
   End Sub
 
-  Private Sub frmProcess_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+  Private Sub frmProcess_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
 
-    ' Activated fires whenever the form regains focus. This flag keeps the job from starting more
-    ' than once.
+    ' Activated fires whenever the form regains focus; Shown starts the job where no window manager
+    ' activates the form (Xvfb). This flag keeps the job from starting more than once.
     If mfActivated = False Then 'Wird nur einmal ausgeführt
       mfActivated = True
       CancelPressed = False
