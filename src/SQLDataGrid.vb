@@ -1592,7 +1592,7 @@ Public Class SQLDataGrid : Inherits DataGridView
             If e.Column.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill Then
                 e.Column.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
             End If
-            LastCol = Columns.GetLastColumn(DataGridViewElementStates.Visible, DataGridViewElementStates.None).DisplayIndex
+            LastCol = Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Max(Function(c) c.DisplayIndex)
             If e.Column.DisplayIndex = LastCol Then
                 e.Column.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
             End If

@@ -1181,7 +1181,7 @@ CheckLoadZipFile:
             ' Parts without an archive extension, such as plain folders, only grow
             ' lGlobalUnpackPath. They are extracted together with the next file in a single 7z
             ' call, for example "FOLDER\X.D64".
-            TempFilePath = Dateien(Index).ToUpper
+            TempFilePath = Dateien(Index)
             If Index = 0 Then
                 OrgFilePath = OriginalZipFilePath
             Else

@@ -98,16 +98,17 @@ Public Class frmFilter
                 Next
         End Select
 
-        ' Each row gets a new cell with its own item list, because the choices depend on that
-        ' row's field. Index 3 is COMPARE and index 4 is VALUE.
-        dvFilter.Item(3, ActRow) = New DataGridViewComboBoxCell
+        ' Each row's cells get their own item list, because the choices depend on that row's
+        ' field. Index 3 is COMPARE and index 4 is VALUE. The cells are emptied, not replaced:
+        ' Mono's cell indexer inserts a cell instead of replacing it.
+        dvFilter.Item(3, ActRow).Value = Nothing
         With CType(dvFilter.Item(3, ActRow), DataGridViewComboBoxCell)
             .FlatStyle = FlatStyle.Popup
             .Items.Clear()
             .Items.AddRange(tString)
         End With
 
-        dvFilter.Item(4, ActRow) = New DataGridViewComboBoxCell
+        dvFilter.Item(4, ActRow).Value = Nothing
         With CType(dvFilter.Item(4, ActRow), DataGridViewComboBoxCell)
             .FlatStyle = FlatStyle.Popup
             .Items.Clear()
@@ -327,12 +328,12 @@ Public Class frmFilter
     End Sub
 
     ''' <summary>
-    ''' Row 0 has no row before it, so its join is replaced by an empty, hidden, read-only cell.
+    ''' Row 0 has no row before it, so its join cell is emptied, hidden and made read-only.
     ''' </summary>
     Private Sub MakeFirstCellReadOnly()
         With dvFilter
             If .RowCount > 0 Then
-                .Item(FILTER_COL.JOIN, 0) = New DataGridViewComboBoxCell
+                .Item(FILTER_COL.JOIN, 0).Value = Nothing
                 With CType(.Item(FILTER_COL.JOIN, 0), DataGridViewComboBoxCell)
                     .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing
                     .Items.Clear()
@@ -570,10 +571,11 @@ Public Class frmFilter
     End Sub
 
     ''' <summary>
-    ''' Ignored during setup and during a rename.
+    ''' Ignored during setup and during a rename, and when no filter is left selected (Mono
+    ''' raises it when cmdDel removes the selected filter).
     ''' </summary>
     Private Sub cboFilter_SelectedValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboFilter.SelectedValueChanged
-        If Not fInitForm Then
+        If Not fInitForm AndAlso Not IsNothing(cboFilter.SelectedItem) Then
             ActFilter = CType(cboFilter.SelectedItem, clsFilter)
             Call ShowFilter(ActFilter)
         End If

@@ -72,6 +72,8 @@ Partial Friend Class frmMain
 
                 ' Falls back to a standard font if the C64 font cannot be loaded.
                 If IsNothing(C64Font) Then C64Font = New Font("Microsoft Sans Serif", 8)
+                ' Without an open database the lists have no columns yet; they get the font when built.
+                If C64FileList.Columns.Count = 0 OrElse ChronicList.Columns.Count = 0 Then Exit Select
 
                 With C64FileList.Columns
                     .Item("tProgram").DefaultCellStyle.Font = C64Font

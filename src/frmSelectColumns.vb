@@ -54,8 +54,8 @@ Public Class frmSelectColumns
         If fResetLayout Then
             'AutoSizeMode of last visible column to none 
             'avoids automatically reordering columns
-            Dim iLast As Integer = mDGV.Columns.GetLastColumn(DataGridViewElementStates.Visible, _
-                                                                DataGridViewElementStates.None).DisplayIndex
+            Dim iLast As Integer = mDGV.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible) _
+                                                                .Max(Function(c) c.DisplayIndex)
             mDGV.Columns(iLast).AutoSizeMode = DataGridViewAutoSizeColumnMode.None
             mDGV.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.DisplayedCells
         End If
