@@ -9,6 +9,8 @@ Partial Class frmMain
 
     Private Sub ClearImage()
         If Not IsNothing(picPreview.Image) Then picPreview.Image.Dispose()
+        ' A disposed picture left in the box would fail at its next paint.
+        picPreview.Image = Nothing
     End Sub
     Private Sub ClearSearchFields()
         ' Stays set for the whole reset. The assignments below raise the TextChanged and

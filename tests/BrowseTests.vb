@@ -13,6 +13,9 @@ Public Class BrowseTests
     ''' Each test starts from the full lists, as Löschen leaves them.
     ''' </summary>
     Public Sub New()
+        SyncLock Messages
+            Messages.Clear()
+        End SyncLock
         Idle()
         UI(Sub() CallPrivate(Main, "cmdStopSearch_Click", Main.cmdStopSearch, EventArgs.Empty))
         Idle()
