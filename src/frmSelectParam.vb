@@ -53,9 +53,9 @@ Public Class frmSelectParam
 
             'Default-Emu selektieren
             For i As Integer = 0 To cboParams.Items.Count - 1
-                ' The default file is the first in sorted order whose first three letters,
-                ' upper-cased, equal the first three letters of the emulator's name.
-                If cboParams.Items.Item(i).ToString.Substring(0, 3).ToUpper = EmuNames(mEmuType).Substring(0, 3) Then
+                ' The default file is the first in sorted order whose first three letters equal
+                ' those of the emulator's name, both upper-cased.
+                If Strings.Left(cboParams.Items.Item(i).ToString, 3).ToUpper = Strings.Left(EmuNames(mEmuType), 3).ToUpper Then
                     cboParams.SelectedIndex = i
                     Exit For
                 End If
