@@ -278,6 +278,8 @@ Partial Friend Class frmMain
             mfStart = True
             ConnectionPath = "Data Source=" & tNewDBPath & ";"
             FileManager.DBConnectString = ConnectionPath
+            ' Temp files are cached by C64 file ID, which the next database uses again.
+            FileManager.TempFileHasChanged()
 
             ' An empty connect string read back is treated as a failed connection, and
             ' ConnectionPath is cleared with it.

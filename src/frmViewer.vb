@@ -446,7 +446,7 @@ Public Class frmViewer
     Dim cS As String = ""
     Dim wrkStr As New StringBuilder
     If ReadFileToBuffer() Then
-      Do 'cOffset endet 1 vor dem Dateiende
+      Do
         ' Lines longer than 80 characters are wrapped.
         If cS.Length > 80 Then
           If wrkStr.Length <> 0 Then wrkStr.Append(Environment.NewLine)
@@ -469,7 +469,7 @@ Public Class frmViewer
           cS = ""
         End If
         cOffset += 1
-      Loop Until cOffset >= (ViewFileLen - 1) OrElse (cOffset >= 32767)
+      Loop Until cOffset >= ViewFileLen OrElse (cOffset >= 32767)
       If cS <> "" Then wrkStr.Append(cS)
       txtBasic.Text = wrkStr.ToString
     End If
@@ -516,8 +516,8 @@ Public Class frmViewer
   End Function
 
   ''' <summary>
-  ''' Cells of a row must be requested address first, then hex, then text. The address cell clears
-  ''' mText, each hex cell appends one character, and the text cell shows what has built up.
+  ''' Each hex cell appends one character to mText. The text cell clears mText and asks for the hex
+  ''' cells of its row once each, in order (the grid may ask for cells more than once, in any order).
   ''' </summary>
   Private Sub dView_CellValueNeeded(sender As Object, e As DataGridViewCellValueEventArgs) Handles dView.CellValueNeeded
     If dView.Columns(e.ColumnIndex).Name = "Adress" Then
@@ -529,6 +529,8 @@ Public Class frmViewer
       End If
       mText = ""
     ElseIf dView.Columns(e.ColumnIndex).Name = "ASCII" Then
+      mText = ""
+      For i = 1 To mColsPerRow : Dim vCell As Object = dView(i, e.RowIndex).Value : Next
       e.Value = mText
     Else
       'bei Dateilängen über 64k Puffer einsetzen und LoadSteam
