@@ -18,7 +18,8 @@ Public Class myCustomProgressBar
 
     Public Overrides Property Text As String
         Get
-            Return _Text
+            ' Mono creates the window with Text as its caption and fails on Nothing.
+            Return If(_Text, "")
         End Get
         Set(value As String)
             _Text = value
@@ -29,8 +30,8 @@ Public Class myCustomProgressBar
     Const WmPaint As Integer = 15
 
     Protected Overrides Sub OnPaint(e As PaintEventArgs)
+        ' Mono draws the bar itself and then calls OnPaint, so a Refresh here would repaint without end.
         PaintText()
-        Me.Refresh()
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)

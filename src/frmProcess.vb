@@ -108,8 +108,9 @@ Public Class frmProcess
 
     Select Case Params.Action
       Case Actions.Action_CopyFile, Actions.Action_ExtractPRG, Actions.Action_MoveFile
-        ' This opens the target folder of the finished copy, move or extraction in Explorer.
-        Process.Start("explorer", "/e,""" + GetShortPath(Params.Path) + """")
+        ' This opens the target folder of the finished copy, move or extraction in Explorer. Its
+        ' closing backslash would escape the quote in Mono's argument split.
+        Process.Start("explorer", "/e,""" + GetShortPath(Params.Path).TrimEnd("\"c) + """")
       Case Else
         Dim frm As New frmSearchPath(dsLostFiles, mNewPath)
 
@@ -481,7 +482,7 @@ Public Class frmProcess
                     If IsMarkedFiles Then
                       tUnpackPath = GetValue("Select tUnpackPath From MainFiles where ID=" + Param_ID.ToString, SqlLite)
                     Else
-                      tUnpackPath = DG.SelectedRows(i).Item("tUnpackPath")
+                      tUnpackPath = DG.SelectedRows(i).Item("tUnpackpath")
                     End If
 
                     If tUnpackPath.ToString <> "" Then
@@ -624,14 +625,14 @@ Public Class frmProcess
     Try
       Dim s As New StringBuilder()
       Columns = New List(Of String)
-      Dim col As DataGridViewColumn = dgv.Columns.GetFirstColumn(DataGridViewElementStates.Visible)
+      Dim col As DataGridViewColumn = dgv.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).First
 
       Columns.Add(col.Name)
       Do
         ' The header line lists the visible columns in display order. Columns keeps their names so
         ' that data rows follow the same order.
         s.Append(col.HeaderText + Chr(9))
-        col = dgv.Columns.GetNextColumn(col, DataGridViewElementStates.Visible, DataGridViewElementStates.None)
+        col = dgv.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible AndAlso c.DisplayIndex > col.DisplayIndex).OrderBy(Function(c) c.DisplayIndex).FirstOrDefault
         If Not IsNothing(col) Then Columns.Add(col.Name)
       Loop Until col Is Nothing
 
@@ -872,10 +873,10 @@ Public Class frmProcess
 
   End Sub
 
-  Private Sub frmProcess_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+  Private Sub frmProcess_Activated(sender As Object, e As EventArgs) Handles Me.Activated, Me.Shown
 
-    ' Activated fires whenever the form regains focus. This flag keeps the job from starting more
-    ' than once.
+    ' Activated fires whenever the form regains focus; Shown starts the job where no window manager
+    ' activates the form (Xvfb). This flag keeps the job from starting more than once.
     If mfActivated = False Then 'Wird nur einmal ausgeführt
       mfActivated = True
       CancelPressed = False
@@ -1025,7 +1026,7 @@ Public Class frmProcess
         cmdCancel.Enabled = False
 
       Case Actions.Action_CopyToClipboard
-        Me.Size = New Size(50, 20)
+        Me.Size = New Size(200, 100)
         StartPosition = FormStartPosition.CenterParent
 
       Case Actions.Action_DeleteTempPath
