@@ -78,7 +78,8 @@ Partial Friend Class frmMain
                                         Dim tPath As String = .SelectedRows(iCounter).Item("tPath")
                                         ' Verzeichnis, falls es nicht vorhanden oder löschbar ist, ignorieren. 
                                         Try
-                                            My.Computer.FileSystem.DeleteFile(tPath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin)
+                                            ' Mono's three-argument overload deletes a folder of that name; this one deletes the file.
+                                            My.Computer.FileSystem.DeleteFile(tPath, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.SendToRecycleBin, FileIO.UICancelOption.ThrowException)
                                         Catch ex As OperationCanceledException
                                             deletionFailed = True
                                             ' Cancelling the recycle-bin dialog stops the whole
