@@ -1181,7 +1181,7 @@ CheckLoadZipFile:
             ' Parts without an archive extension, such as plain folders, only grow
             ' lGlobalUnpackPath. They are extracted together with the next file in a single 7z
             ' call, for example "FOLDER\X.D64".
-            TempFilePath = Dateien(Index).ToUpper
+            TempFilePath = Dateien(Index)
             If Index = 0 Then
                 OrgFilePath = OriginalZipFilePath
             Else
@@ -1411,7 +1411,7 @@ CheckLoadZipFile:
 
                         If iSize >= 0 Then
                             Using WriteHandle As System.IO.FileStream = System.IO.File.Open(tmpSrcFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-                                WriteHandle.Write(bByteArray, 0, bByteArray.Length - 1)
+                                WriteHandle.Write(bByteArray, 0, bByteArray.Length)
                             End Using
                             If ExtractPath = "" Then
                                 'Add file as buffer
