@@ -35,7 +35,7 @@ Public Class frmError
     End Sub
     Private Sub ShowPath()
         If lvErrors.SelectedItems.Count > 0 Then
-            Dim mPath As String = lvErrors.SelectedItems.Item(0).SubItems(0).Text.ToLower
+            Dim mPath As String = lvErrors.SelectedItems.Item(0).SubItems(0).Text
             Dim mArchivIndex As Integer = 0
             Dim mArchivIndexLast As Integer = 0
 
@@ -44,11 +44,11 @@ Public Class frmError
             ' "c:\a.zip".
             For Each mArchive As String In Split(".ZIP;.7Z;.RAR;.GZ;.LHA;.ISO", ";")
                 Dim mSearch As String = mArchive.ToLower & "\"
-                If mPath.Contains(mSearch) Then
+                If mPath.ToLower.Contains(mSearch) Then
                     If mArchivIndex <> 0 Then mArchivIndexLast = mArchivIndex
                     ' The end lies just before the backslash, so the cut path ends with the
                     ' archive name.
-                    mArchivIndex = mPath.IndexOf(mSearch) + mArchive.Length
+                    mArchivIndex = mPath.ToLower.IndexOf(mSearch) + mArchive.Length
                 End If
             Next
 
