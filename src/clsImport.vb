@@ -1415,7 +1415,7 @@ CheckLoadZipFile:
 
                         If iSize >= 0 Then
                             Using WriteHandle As System.IO.FileStream = System.IO.File.Open(tmpSrcFile, System.IO.FileMode.Create, System.IO.FileAccess.Write)
-                                WriteHandle.Write(bByteArray, 0, bByteArray.Length - 1)
+                                WriteHandle.Write(bByteArray, 0, bByteArray.Length)
                             End Using
                             If ExtractPath = "" Then
                                 'Add file as buffer

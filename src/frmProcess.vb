@@ -119,8 +119,9 @@ Public Class frmProcess
 
     Select Case Params.Action
       Case Actions.Action_CopyFile, Actions.Action_ExtractPRG, Actions.Action_MoveFile
-        ' This opens the target folder of the finished copy, move or extraction in Explorer.
-        Process.Start("explorer", "/e,""" + GetShortPath(Params.Path) + """")
+        ' This opens the target folder of the finished copy, move or extraction in Explorer. Its
+        ' closing backslash would escape the quote in Mono's argument split.
+        Process.Start("explorer", "/e,""" + GetShortPath(Params.Path).TrimEnd("\"c) + """")
       Case Else
         Dim frm As New frmSearchPath(dsLostFiles, mNewPath)
 
@@ -492,7 +493,7 @@ Public Class frmProcess
                     If IsMarkedFiles Then
                       tUnpackPath = GetValue("Select tUnpackPath From MainFiles where ID=" + Param_ID.ToString, SqlLite)
                     Else
-                      tUnpackPath = DG.SelectedRows(i).Item("tUnpackPath")
+                      tUnpackPath = DG.SelectedRows(i).Item("tUnpackpath")
                     End If
 
                     If tUnpackPath.ToString <> "" Then
@@ -635,14 +636,14 @@ Public Class frmProcess
     Try
       Dim s As New StringBuilder()
       Columns = New List(Of String)
-      Dim col As DataGridViewColumn = dgv.Columns.GetFirstColumn(DataGridViewElementStates.Visible)
+      Dim col As DataGridViewColumn = dgv.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).First
 
       Columns.Add(col.Name)
       Do
         ' The header line lists the visible columns in display order. Columns keeps their names so
         ' that data rows follow the same order.
         s.Append(col.HeaderText + Chr(9))
-        col = dgv.Columns.GetNextColumn(col, DataGridViewElementStates.Visible, DataGridViewElementStates.None)
+        col = dgv.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible AndAlso c.DisplayIndex > col.DisplayIndex).OrderBy(Function(c) c.DisplayIndex).FirstOrDefault
         If Not IsNothing(col) Then Columns.Add(col.Name)
       Loop Until col Is Nothing
 
@@ -1038,7 +1039,7 @@ Public Class frmProcess
         cmdCancel.Enabled = False
 
       Case Actions.Action_CopyToClipboard
-        Me.Size = New Size(50, 20)
+        Me.Size = New Size(200, 100)
         StartPosition = FormStartPosition.CenterParent
 
       Case Actions.Action_DeleteTempPath
