@@ -177,6 +177,7 @@ Public Class FileCommandTests
                CallPrivate(Main, "ToggleView", GetViewText(View.Chronic))
                CallPrivate(Main, "BuildMainFileList", 4)
            End Sub)
+        WaitFor(Function() UI(Function() {"MainFileList", "C64FileList", "ChronicList"}.All(Function(Name) Not Grid(Name).IsLoading)))
         SelectRows("ChronicList", "tProgram", "HELLO")
         UI(Sub()
                Grid("ChronicList").Focus()
