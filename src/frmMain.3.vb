@@ -164,7 +164,7 @@ Partial Friend Class frmMain
         End If
 
         ' The C64 icon constant goes in as a literal column, so every row gets the same CIcon.
-        sSQL = "Select C.ID,F.ID,iFiletype as FIcon," & ICON_C64.ToString & " As CIcon," _
+        sSQL = "Select C.ID,F.ID,iFileType as FIcon," & ICON_C64.ToString & " As CIcon," _
              & MakeFieldName("tProgram", "C64-Datei", True) & "," _
              & MakeFieldName("tExtension", "C64-Dateityp", True) & "," _
              & MakeFieldName("iSize", "Größe", True) & "," _

@@ -155,7 +155,7 @@ Partial Class frmMain
         ' AndAlso binds tighter than OrElse. The main list is also rebuilt when it is not the
         ' active view and chkNewFiles is checked.
         If (sLists And Section.MainList) = Section.MainList OrElse Not IsViewActive(View.Mainlist) AndAlso chkNewFiles.Checked Then
-            Dim tmainSQL As String = "SELECT " & IIf(mfC64Query, "Distinct", "").ToString & " F.ID,iFiletype AS Icon,iArchivType," & MakeFieldName("tType", "Filetyp", True) & "," &
+            Dim tmainSQL As String = "SELECT " & IIf(mfC64Query, "Distinct", "").ToString & " F.ID,iFileType AS Icon,iArchivType," & MakeFieldName("tType", "Filetyp", True) & "," &
                             MakeFieldName("tFilename", "Disk, Tape,...", True) & "," & MakeFieldName("tPath", "Dateipfad", True) & "," &
                             MakeFieldName("tUnpackpath", "Archivpfad", True) & "," & MakeFieldName("F.tsChanged", "Erstellt", True) & "," &
                             MakeFieldName("F.tsCreated", "Importiert", True) & "," & MakeFieldName("F.iFavorite", "Favoriten", True)
@@ -176,7 +176,7 @@ Partial Class frmMain
             MainFileList.InitDataGrid(tmainSQL & sC64Joins, tSQL.ToString, 3)
         End If
         If (sLists And Section.ChronicList) = Section.ChronicList Then
-            Dim tChronicSQL As String = "SELECT H.ID,F.ID,C.ID,iFiletype AS FIcon," & ICON_Time.ToString & " As TIcon,tParam," & MakeFieldName("tsStarted", "Gestartet", True) & "," & MakeFieldName("tFilename", "Disk, Tape,...", True) & "," &
+            Dim tChronicSQL As String = "SELECT H.ID,F.ID,C.ID,iFileType AS FIcon," & ICON_Time.ToString & " As TIcon,tParam," & MakeFieldName("tsStarted", "Gestartet", True) & "," & MakeFieldName("tFilename", "Disk, Tape,...", True) & "," &
                             MakeFieldName("tProgram", "C64-Datei", True) & "," & MakeFieldName("tPath", "Dateipfad", True) & "," & MakeFieldName("tProg", "Emulator", True)
             ' Adds the prefix only when the main list block did not already add it.
             If tSQL.Length > 0 AndAlso Not tSQL.ToString.StartsWith(" where") Then tSQL.Insert(0, " where ")

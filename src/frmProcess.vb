@@ -493,7 +493,7 @@ Public Class frmProcess
                     If IsMarkedFiles Then
                       tUnpackPath = GetValue("Select tUnpackPath From MainFiles where ID=" + Param_ID.ToString, SqlLite)
                     Else
-                      tUnpackPath = DG.SelectedRows(i).Item("tUnpackpath")
+                      tUnpackPath = DG.SelectedRows(i).Item("tUnpackPath")
                     End If
 
                     If tUnpackPath.ToString <> "" Then
