@@ -406,7 +406,7 @@ Partial Friend Class frmMain
                         End If
 
                         ' Launches the file through its Windows association.
-                        If Environment.OSVersion.Platform = PlatformID.Win32NT Then Process.Start(MainFile) Else Process.Start("xdg-open", """" & MainFile.Replace("\", "/") & """")
+                        ShellOpen(MainFile)
                     ElseIf mtDateiarg = "Notepad.exe" OrElse FileExistsMsg(mtDateiarg, TranslateText("Start")) Then
                         'Parameterauswertung
                         Me.Cursor = Cursors.WaitCursor

@@ -493,9 +493,9 @@ Partial Friend Class frmMain
                 ' An empty LanguageFile setting selects the first help page; any language file
                 ' selects the second.
                 If Config("LanguageFile").Value = "" Then
-                    If Environment.OSVersion.Platform = PlatformID.Win32NT Then Call System.Diagnostics.Process.Start("www.c64-archive-help.example/documents/c64archiv.html") Else Process.Start("xdg-open", "http://www.c64-archive-help.example/documents/c64archiv.html")
+                    Call ShellOpen("www.c64-archive-help.example/documents/c64archiv.html")
                 Else
-                    If Environment.OSVersion.Platform = PlatformID.Win32NT Then Call System.Diagnostics.Process.Start("www.c64-archive-help.example/documents/c64archiv_en.html") Else Process.Start("xdg-open", "http://www.c64-archive-help.example/documents/c64archiv_en.html")
+                    Call ShellOpen("www.c64-archive-help.example/documents/c64archiv_en.html")
                 End If
             ' C64-USB Playerbuttons
             Case "START"

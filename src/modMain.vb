@@ -1497,6 +1497,20 @@ Module modMain
         Return sFile.Substring(0, i)
     End Function
 
+    ''' <summary>
+    ''' Hands a file or an address to the program the desktop opens it with: Windows' shell, or
+    ''' xdg-open elsewhere, which takes an address without its scheme for a file.
+    ''' </summary>
+    Public Sub ShellOpen(ByVal tTarget As String)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+            Process.Start(tTarget)
+        ElseIf tTarget.StartsWith("www.") Then
+            Process.Start("xdg-open", "http://" & tTarget)
+        Else
+            Process.Start("xdg-open", """" & tTarget.Replace("\", "/") & """")
+        End If
+    End Sub
+
     Public Sub OpenFilePath(ByVal tPath As String)
         If FileExistsMsg(tPath, TranslateText("Dateipfad öffnen")) = True Then
             Cursor.Current = Cursors.WaitCursor
