@@ -18,6 +18,8 @@ Partial Class frmMain
     Private SearchCompareText() As String = {"beginnt mit", "enthält"}
     Private myDelegate As New UpdateTextBoxDelg(AddressOf UpdateTextBox)
     Private myDelegateErr As New UpdateLabelDlg(AddressOf UpdateLabel)
+    ' The sidebar's distance to the form's right and bottom edges, as designed.
+    Private mSidebarMargin As Size
 
     Public Sub New()
 
@@ -37,6 +39,7 @@ Partial Class frmMain
 
         Me.DoubleBuffered = True
         splitSidebar.Visible = False
+        mSidebarMargin = ClientSize - splitSidebar.Size
 
         ' Showing and closing the popup once at zero opacity takes it through its first display
         ' without anything appearing on screen. Opacity must go back to 1 afterwards, or later
@@ -576,6 +579,8 @@ Partial Class frmMain
         ' The sidebar was hidden in the constructor and is only shown once the splitter positions
         ' are applied.
         splitSidebar.Visible = True
+        ' Mono lays out no hidden control, so the sidebar missed the form's sizing by SetWindowPos.
+        splitSidebar.Size = ClientSize - mSidebarMargin
 
         mfStart = True
 

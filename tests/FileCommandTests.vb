@@ -85,7 +85,8 @@ Public Class FileCommandTests
                End Sub)
             WaitFor(Function() UI(Function() ParamDialog.Controls.Find("cboParam", True)(0).Text = "-warp"))
             UI(Sub() Click(ParamDialog, "cmdOK"))
-            WaitFor(Function() OpenForm("frmParam") Is Nothing)
+            ' The row is added once frmParam's ShowDialog has returned; a Start before that would miss it.
+            WaitFor(Function() UI(Function() DirectCast(Properties.Controls.Find("dvParams", True)(0), DataGridView).Rows.Cast(Of DataGridViewRow).Any(Function(Row) CStr(Row.Cells(2).Value) = "-warp")))
             Main.BeginInvoke(Sub() Click(Properties, "cmdStart"))
             WaitFor(Function() File.Exists(WorkPath & "stub.log") AndAlso File.ReadAllText(WorkPath & "stub.log").Contains("-warp"))
             UI(Sub() Click(Properties, "cmdOK"))

@@ -16,6 +16,11 @@ Public Class StartupTests
         Assert.StartsWith("4.5.", GetVersion())
     End Sub
 
+    <Fact> Public Sub SidebarFillsTheWindowSizedAtStart()
+        ' Sub Main sizes the window to the screen while the sidebar is still hidden.
+        Assert.Equal(UI(Function() Main.ClientSize.Height), UI(Function() Main.splitSidebar.Bottom))
+    End Sub
+
     <Fact> Public Sub SettingsAreWrittenAndReadBack()
         UI(Sub()
                Config("CacheLimit").Value = "800"
