@@ -15,7 +15,6 @@ Imports C64Archiv.CFDataGridView
 Partial Friend Class frmMain
     Inherits System.Windows.Forms.Form
 
-
 #Region "List procedures"
 
 

@@ -233,7 +233,6 @@ Module modDB
     Public Const FILE_ATTRIBUTE_TEMPORARY As Integer = &H100
     Public Const FILE_ATTRIBUTE_COMPRESSED As Integer = &H800
 
-
     ''' <summary>
     ''' AddWhere funktion
     ''' </summary>

@@ -6,7 +6,6 @@ Imports Microsoft.Win32
 
 Module modMain
 
-
 #Region "Constant Values "
 
     Public Const DefFont As String = "Microsoft Sans Serif"

@@ -198,13 +198,6 @@ End Class
 Friend Module DialogPlayer
 
     ''' <summary>
-    ''' A Private WithEvents member of the main window, e.g. its lists.
-    ''' </summary>
-    Public Function Member(Of T)(Name As String) As T
-        Return DirectCast(GetType(frmMain).GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), T)
-    End Function
-
-    ''' <summary>
     ''' Plays the user on a dialog the program shows modally: while it is shown, Act runs on the
     ''' program's thread every 200 ms until it returns True (its part done). Gives up when the
     ''' dialog is not shown within Seconds.

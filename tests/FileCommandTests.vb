@@ -41,11 +41,11 @@ Public Class FileCommandTests
     Private Shared Sub ShowLists()
         UI(Sub()
                Main.FileManager.CountFiles()
-               Grid("MainFileList").Requery(False)
-               Grid("C64FileList").Requery(False)
+               Member(Of SQLDataGrid)("MainFileList").Requery(False)
+               Member(Of SQLDataGrid)("C64FileList").Requery(False)
                CallPrivate(Main, "BuildMainFileList", 7)
            End Sub)
-        WaitFor(Function() UI(Function() Grid("MainFileList").DataCount = Main.FileManager.MainFilesCount AndAlso Grid("C64FileList").DataCount = Main.FileManager.C64Count), 15)
+        WaitFor(Function() UI(Function() Member(Of SQLDataGrid)("MainFileList").DataCount = Main.FileManager.MainFilesCount AndAlso Member(Of SQLDataGrid)("C64FileList").DataCount = Main.FileManager.C64Count), 15)
     End Sub
 
     <Fact> Public Sub PropertiesRenameTheFileOnDiskAndInTheDatabase()
@@ -174,17 +174,17 @@ Public Class FileCommandTests
         End Using
         UI(Sub()
                Main.FileManager.CountFiles()
-               Grid("ChronicList").Requery(False)
+               Member(Of SQLDataGrid)("ChronicList").Requery(False)
                CallPrivate(Main, "ToggleView", GetViewText(View.Chronic))
                CallPrivate(Main, "BuildMainFileList", 4)
            End Sub)
-        WaitFor(Function() UI(Function() {"MainFileList", "C64FileList", "ChronicList"}.All(Function(Name) Not Grid(Name).IsLoading)))
+        WaitFor(Function() UI(Function() {"MainFileList", "C64FileList", "ChronicList"}.All(Function(Name) Not Member(Of SQLDataGrid)(Name).IsLoading)))
         SelectRows("ChronicList", "tProgram", "HELLO")
         UI(Sub()
-               Grid("ChronicList").Focus()
+               Member(Of SQLDataGrid)("ChronicList").Focus()
                CallPrivate(Main, "DoCommand", "DELETE")
            End Sub)
-        WaitFor(Function() UI(Function() {"MainFileList", "C64FileList", "ChronicList"}.All(Function(Name) Not Grid(Name).IsLoading)))
+        WaitFor(Function() UI(Function() {"MainFileList", "C64FileList", "ChronicList"}.All(Function(Name) Not Member(Of SQLDataGrid)(Name).IsLoading)))
         UI(Sub()
                ' The views as they were: the chronicle took the place of the main list.
                CallPrivate(Main, "ToggleView", GetViewText(View.Chronic))
@@ -238,7 +238,7 @@ Public Class FileCommandTests
         WaitFor(Function() File.Exists(Log) AndAlso File.ReadAllText(Log).Contains("explorer" & vbTab & Folder & "game.d64"))
         ' The path cell of the C64 list.
         Dim Row As Integer = SelectRows("C64FileList", "tProgram", "hello2")
-        UI(Sub() CallPrivate(Main, "C64FileList_CellClick", Grid("C64FileList"), New DataGridViewCellEventArgs(Grid("C64FileList").Columns("tPath").Index, Row)))
+        UI(Sub() CallPrivate(Main, "C64FileList_CellClick", Member(Of SQLDataGrid)("C64FileList"), New DataGridViewCellEventArgs(Member(Of SQLDataGrid)("C64FileList").Columns("tPath").Index, Row)))
         WaitFor(Function() File.ReadAllText(Log).Contains("explorer" & vbTab & Folder & "arch.zip"))
         ' An error of the error list names a member of an archive: the archive is shown.
         Using Errors As New frmError With {.ErrorList = New Dictionary(Of String, String) From {{Folder & "arch.zip\inner\x.prg", "Fehler"}}}
@@ -293,9 +293,9 @@ Public Class FileCommandTests
     Private Shared Function SelectRows(GridName As String, Column As String, ParamArray Values As String()) As Integer
         ' The C64 list shows all programs, as the button "Alle C64" makes it.
         If GridName = "C64FileList" Then UI(Sub() CallPrivate(Main, "cmdAllC64_Click", Main, EventArgs.Empty))
-        WaitFor(Function() UI(Function() Not Grid(GridName).IsLoading))
+        WaitFor(Function() UI(Function() Not Member(Of SQLDataGrid)(GridName).IsLoading))
         Return UI(Function()
-               Dim List As SQLDataGrid = Grid(GridName)
+               Dim List As SQLDataGrid = Member(Of SQLDataGrid)(GridName)
                List.SelectedRows.Clear()
                Dim Found As New List(Of Integer)
                For Each Value As String In Values
@@ -388,10 +388,6 @@ Public Class FileCommandTests
         Return Opened("frmViewer", Sub() CallPrivate(Main, "DoCommand", "BASHEX"))
     End Function
 
-    Private Shared Function Grid(Name As String) As SQLDataGrid
-        Return DirectCast(GetType(frmMain).GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), SQLDataGrid)
-    End Function
-
     ''' <summary>
     ''' Starts Action on the program's thread without waiting for it and returns the dialog it opens.
     ''' </summary>
@@ -399,19 +395,6 @@ Public Class FileCommandTests
         Main.BeginInvoke(Action)
         WaitFor(Function() OpenForm(Name) IsNot Nothing)
         Return OpenForm(Name)
-    End Function
-
-    Private Shared Function Rows(Sql As String) As List(Of String)
-        Dim Result As New List(Of String)
-        Using Connection As New SQLiteConnection(ConnectionPath)
-            Connection.Open()
-            Using Reader As SQLiteDataReader = New SQLiteCommand(Sql, Connection).ExecuteReader
-                While Reader.Read
-                    Result.Add(String.Join("|", Enumerable.Range(0, Reader.FieldCount).Select(Function(i) Reader.GetValue(i).ToString)))
-                End While
-            End Using
-        End Using
-        Return Result
     End Function
 
     ''' <summary>
@@ -427,29 +410,6 @@ Public Class FileCommandTests
         Next
         Result.AddRange({0, 0})
         Return Result.ToArray
-    End Function
-
-    ''' <summary>
-    ''' A D64 image with its directory on 18/1 and each file on its own sectors of track 17.
-    ''' </summary>
-    Private Shared Function D64(Files As (Name As String, Typ As Integer, Data As Byte())()) As Byte()
-        Dim Image(174847) As Byte
-        Const Track17 As Integer = 16 * 21 * 256, Dir As Integer = 17 * 21 * 256 + 256
-        Image(Dir - 256) = 18 : Image(Dir - 255) = 1 : Image(Dir - 254) = &H41
-        Dim Sector As Integer = 0
-        For i As Integer = 0 To Files.Length - 1
-            Dim Entry As Integer = Dir + i * 32
-            If i = 0 Then Image(Entry + 1) = &HFF
-            Image(Entry + 2) = CByte(Files(i).Typ) : Image(Entry + 3) = 17 : Image(Entry + 4) = CByte(Sector)
-            For c As Integer = 0 To 15
-                Image(Entry + 5 + c) = If(c < Files(i).Name.Length, CByte(AscW(Files(i).Name(c))), CByte(&HA0))
-            Next
-            Image(Entry + 30) = 1
-            Image(Track17 + Sector * 256 + 1) = CByte(Files(i).Data.Length + 1)
-            Files(i).Data.CopyTo(Image, Track17 + Sector * 256 + 2)
-            Sector += 1
-        Next
-        Return Image
     End Function
 
     ''' <summary>

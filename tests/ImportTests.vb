@@ -1,4 +1,3 @@
-Imports System.Data.SQLite
 Imports System.Reflection
 Imports System.Text
 
@@ -32,7 +31,7 @@ Public Class ImportTests
         Assert.Equal("FILE 23|PRG|24|0", Programs.Last)
         ' The new files are shown in the main list.
         Assert.True(UI(Function() DirectCast(Main.Controls.Find("chkNewFiles", True)(0), CheckBox).Checked))
-        Assert.Equal(1, UI(Function() Grid("MainFileList").RowCount))
+        Assert.Equal(1, UI(Function() Member(Of SQLDataGrid)("MainFileList").RowCount))
     End Sub
 
     <Fact> Public Sub FolderImportReportsBadFilesAndImportsTheRest()
@@ -314,35 +313,15 @@ Public Class ImportTests
     ''' Selects the first Count rows of the main list as clicks do, once the list has loaded them.
     ''' </summary>
     Private Shared Sub SelectMainRows(Count As Integer)
-        WaitFor(Function() UI(Function() Not Grid("MainFileList").IsLoading AndAlso Grid("MainFileList").RowCount >= Count))
+        WaitFor(Function() UI(Function() Not Member(Of SQLDataGrid)("MainFileList").IsLoading AndAlso Member(Of SQLDataGrid)("MainFileList").RowCount >= Count))
         UI(Sub()
-               Grid("MainFileList").SelectedRows.Clear()
+               Member(Of SQLDataGrid)("MainFileList").SelectedRows.Clear()
                For Row As Integer = 0 To Count - 1
-                   Grid("MainFileList").SelectedRows.Add(Row)
+                   Member(Of SQLDataGrid)("MainFileList").SelectedRows.Add(Row)
                Next
-               CallPrivate(Main, "GetListItem", Grid("MainFileList"), 0)
+               CallPrivate(Main, "GetListItem", Member(Of SQLDataGrid)("MainFileList"), 0)
            End Sub)
     End Sub
-
-    Private Shared Function Grid(Name As String) As SQLDataGrid
-        Return DirectCast(GetType(frmMain).GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), SQLDataGrid)
-    End Function
-
-    ''' <summary>
-    ''' The rows of a query on the open database, the columns joined by "|".
-    ''' </summary>
-    Private Shared Function Rows(Sql As String) As List(Of String)
-        Dim Result As New List(Of String)
-        Using Connection As New SQLiteConnection(ConnectionPath)
-            Connection.Open()
-            Using Reader As SQLiteDataReader = New SQLiteCommand(Sql, Connection).ExecuteReader
-                While Reader.Read
-                    Result.Add(String.Join("|", Enumerable.Range(0, Reader.FieldCount).Select(Function(i) Reader.GetValue(i).ToString)))
-                End While
-            End Using
-        End Using
-        Return Result
-    End Function
 
 #End Region
 

@@ -99,17 +99,6 @@ Public Class StartExitTests
                      Filter.Items.Values.Select(Function(i) i.Join & ":" & i.Field & ":" & i.Compare & ":" & i.Value))
     End Sub
 
-    Private Shared Sub ClearSettings()
-        Config.Folders.Clear()
-        Config.Databases.Clear()
-        Config.Filters.Clear()
-        Config.MainList.Clear()
-        Config.C64FileList.Clear()
-        Config.ChronicList.Clear()
-        Config.Windows.Clear()
-        gEmulList.Clear()
-    End Sub
-
 End Class
 
 ''' <summary>

@@ -1,3 +1,4 @@
+Imports System.Data.SQLite
 Imports System.Reflection
 Imports System.Threading
 
@@ -110,5 +111,65 @@ Friend Module ProgramFixture
         Directory.CreateDirectory(Folder)
         Return Folder
     End Function
+
+    ''' <summary>
+    ''' A Private WithEvents member of the main window, e.g. its lists.
+    ''' </summary>
+    Public Function Member(Of T)(Name As String) As T
+        Return DirectCast(GetType(frmMain).GetProperty(Name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), T)
+    End Function
+
+    ''' <summary>
+    ''' The rows of a query on the open database, the columns joined by "|".
+    ''' </summary>
+    Public Function Rows(Sql As String) As List(Of String)
+        Dim Result As New List(Of String)
+        Using Connection As New SQLiteConnection(ConnectionPath)
+            Connection.Open()
+            Using Reader As SQLiteDataReader = New SQLiteCommand(Sql, Connection).ExecuteReader
+                While Reader.Read
+                    Result.Add(String.Join("|", Enumerable.Range(0, Reader.FieldCount).Select(Function(i) Reader.GetValue(i).ToString)))
+                End While
+            End Using
+        End Using
+        Return Result
+    End Function
+
+    ''' <summary>
+    ''' A D64 image with its directory on 18/1 and each file on its own sectors of track 17.
+    ''' </summary>
+    Public Function D64(Files As (Name As String, Typ As Integer, Data As Byte())()) As Byte()
+        Dim Image(174847) As Byte
+        Const Track17 As Integer = 16 * 21 * 256, Dir As Integer = 17 * 21 * 256 + 256
+        Image(Dir - 256) = 18 : Image(Dir - 255) = 1 : Image(Dir - 254) = &H41
+        Dim Sector As Integer = 0
+        For i As Integer = 0 To Files.Length - 1
+            Dim Entry As Integer = Dir + i * 32
+            If i = 0 Then Image(Entry + 1) = &HFF
+            Image(Entry + 2) = CByte(Files(i).Typ) : Image(Entry + 3) = 17 : Image(Entry + 4) = CByte(Sector)
+            For c As Integer = 0 To 15
+                Image(Entry + 5 + c) = If(c < Files(i).Name.Length, CByte(AscW(Files(i).Name(c))), CByte(&HA0))
+            Next
+            Image(Entry + 30) = 1
+            Image(Track17 + Sector * 256 + 1) = CByte(Files(i).Data.Length + 1)
+            Files(i).Data.CopyTo(Image, Track17 + Sector * 256 + 2)
+            Sector += 1
+        Next
+        Return Image
+    End Function
+
+    ''' <summary>
+    ''' Empties the lists that Sub Main fills from the settings file, as before it reads one.
+    ''' </summary>
+    Public Sub ClearSettings()
+        Config.Folders.Clear()
+        Config.Databases.Clear()
+        Config.Filters.Clear()
+        Config.MainList.Clear()
+        Config.C64FileList.Clear()
+        Config.ChronicList.Clear()
+        Config.Windows.Clear()
+        gEmulList.Clear()
+    End Sub
 
 End Module

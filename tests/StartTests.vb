@@ -17,7 +17,7 @@ Public Class StartTests
         ' Each test gets its own folder: the archive that is open stays in place.
         Archives += 1
         Folder = NewFolder("start" & Archives)
-        File.WriteAllBytes(Folder & "games.d64", D64("GAME ONE", "INTRO_2", "MENU$"))
+        File.WriteAllBytes(Folder & "games.d64", D64({("GAME ONE", &H82, New Byte() {1, 8}), ("INTRO_2", &H82, New Byte() {1, 8}), ("MENU$", &H82, New Byte() {1, 8})}))
         Dim Sid(133) As Byte
         Text.Encoding.ASCII.GetBytes("PSID").CopyTo(Sid, 0)
         Sid(5) = 2 : Sid(7) = &H7C : Sid(15) = 3 : Sid(17) = 1
@@ -187,22 +187,5 @@ Public Class StartTests
             Command.ExecuteNonQuery()
         End Using
     End Sub
-
-    ''' <summary>
-    ''' A D64 image (35 tracks) whose directory (track 18, sector 1) lists one-block PRG files on track 1.
-    ''' </summary>
-    Private Shared Function D64(ParamArray Names As String()) As Byte()
-        Dim Image(174847) As Byte
-        Const Directory As Integer = &H16600
-        Image(Directory + 1) = &HFF
-        For i As Integer = 0 To Names.Length - 1
-            Image(i * 256 + 1) = 3
-            Image(i * 256 + 2) = 1 : Image(i * 256 + 3) = 8
-            Dim Entry As Integer = Directory + 32 * i
-            Image(Entry + 2) = &H82 : Image(Entry + 3) = 1 : Image(Entry + 4) = CByte(i) : Image(Entry + 30) = 1
-            Text.Encoding.GetEncoding(28591).GetBytes(Names(i).PadRight(16, ChrW(&HA0))).CopyTo(Image, Entry + 5)
-        Next
-        Return Image
-    End Function
 
 End Class

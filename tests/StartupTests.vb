@@ -27,15 +27,7 @@ Public Class StartupTests
                Config.Folders.Add("C:\Games\")
                Assert.True(SaveXMlFile())
                Config("CacheLimit").Value = "500"
-               ' Sub Main reads the file into empty lists.
-               Config.Folders.Clear()
-               Config.Databases.Clear()
-               Config.Filters.Clear()
-               Config.MainList.Clear()
-               Config.C64FileList.Clear()
-               Config.ChronicList.Clear()
-               Config.Windows.Clear()
-               gEmulList.Clear()
+               ClearSettings()
                Assert.True(CallPrivate(GetType(modMain), "ReadXMlFile"))
            End Sub)
         Assert.True(File.Exists(WorkPath & "C64-Archiv.cfg"))
