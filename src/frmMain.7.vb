@@ -563,6 +563,9 @@ Partial Class frmMain
     Private Sub frmMain_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
 
         Call ArrangeSearchControls()
+        ' Mono lays out no hidden control, so the sidebar missed the form's sizing by SetWindowPos.
+        ' It is sized before the splitter positions, which Mono would otherwise scale with it.
+        splitSidebar.Size = ClientSize - mSidebarMargin
 
         ' An out-of-range splitter value throws. The assignments after the failing one are then
         ' skipped and keep their designer values.
@@ -579,8 +582,6 @@ Partial Class frmMain
         ' The sidebar was hidden in the constructor and is only shown once the splitter positions
         ' are applied.
         splitSidebar.Visible = True
-        ' Mono lays out no hidden control, so the sidebar missed the form's sizing by SetWindowPos.
-        splitSidebar.Size = ClientSize - mSidebarMargin
 
         mfStart = True
 

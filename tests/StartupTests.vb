@@ -17,8 +17,11 @@ Public Class StartupTests
     End Sub
 
     <Fact> Public Sub SidebarFillsTheWindowSizedAtStart()
-        ' Sub Main sizes the window to the screen while the sidebar is still hidden.
+        ' Sub Main sizes the window to the screen while the sidebar is still hidden; the splitter
+        ' positions are then taken as set, not scaled with the sidebar.
         Assert.Equal(UI(Function() Main.ClientSize.Height), UI(Function() Main.splitSidebar.Bottom))
+        Assert.Equal(UI(Function() Config("SplitPosSidebar").Value), UI(Function() Main.splitSidebar.SplitterDistance.ToString))
+        Assert.Equal(UI(Function() Config("SplitPosListsPreview").Value), UI(Function() Main.splitFilesPreview.SplitterDistance.ToString))
     End Sub
 
     <Fact> Public Sub SettingsAreWrittenAndReadBack()
