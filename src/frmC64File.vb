@@ -158,6 +158,8 @@ Public Class frmC64File
         Next
 
       End If
+      ' Mono begins the edit of the first check box before the row's values are set.
+      .CancelEdit()
     End With
 
     AktProfilParams = Me.MakeParamString()

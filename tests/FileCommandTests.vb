@@ -71,7 +71,14 @@ Public Class FileCommandTests
             UI(Sub()
                    Properties.Controls.Find("txtMemo", True)(0).Text = "Mein Spiel"
                    Dim Profiles As ComboBox = DirectCast(Properties.Controls.Find("cboProfils", True)(0), ComboBox)
+                   ' Profile 2 is chosen first, and the grid has the focus when profile 1 is chosen.
+                   Profiles.SelectedItem = Profiles.Items.Cast(Of ComboItem).First(Function(Item) Item.Key = CreateStartParam(Emutype.VICE, Emu.ID, 2))
+                   Dim Grid As DataGridView = DirectCast(Properties.Controls.Find("dvParams", True)(0), DataGridView)
+                   Grid.Focus()
+                   Grid.CurrentCell = Grid(1, 0)
                    Profiles.SelectedItem = Profiles.Items.Cast(Of ComboItem).First(Function(Item) Item.Key = CreateStartParam(Emutype.VICE, Emu.ID, 1))
+                   ' The focus leaves the grid, as a click on a button takes it.
+                   Properties.Controls.Find("cmdStart", True)(0).Focus()
                End Sub)
             Dim ParamDialog As Form = Opened("frmParam", Sub() Click(Properties, "cmdNewPos"))
             Dim Catalogue As Form = Opened("frmSelectParam", Sub() Click(ParamDialog, "cmdParam"))
