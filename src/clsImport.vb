@@ -1362,17 +1362,13 @@ CheckLoadZipFile:
                                         iStart(x) = .ReadByte * 256 * 256 + iStart(x)
                                         iStart(x) = .ReadByte * 256 * 256 * 256 + iStart(x)
                                         Dim tProgName2 As String = ""
-                                        ' iEnd holds a rank in file order. When an earlier entry
-                                        ' starts later in the file, the two ranks are swapped.
-                                        ' Entry x's data then ends where the entry ranked iEnd(x)
-                                        ' + 1 starts.
-                                        iEnd(x) = x
+                                        ' iEnd holds a rank in file order: the new entry counts
+                                        ' the earlier ones before it and moves those after it up
+                                        ' one. Entry x's data then ends where the entry ranked
+                                        ' iEnd(x) + 1 starts.
+                                        iEnd(x) = 0
                                         For y = 0 To x - 1
-                                            If iStart(y) > iStart(x) Then
-                                                iEnd(x) = iEnd(y)
-                                                iEnd(y) = x
-                                                Exit For
-                                            End If
+                                            If iStart(y) > iStart(x) Then iEnd(y) += 1 Else iEnd(x) += 1
                                         Next
                                         .Seek(4, SeekOrigin.Current)
                                         For y = (80 + (x * 32)) To (80 + (x * 32)) + 15

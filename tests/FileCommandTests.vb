@@ -20,7 +20,7 @@ Public Class FileCommandTests
         Folder &= "files" & Path.DirectorySeparatorChar
         File.WriteAllBytes(Folder & "hello.prg", Hello)
         File.WriteAllBytes(Folder & "game.d64", D64({("HELLO", &H82, Hello), ("OTHER", &H82, Other), ("NOTES", &H81, Text.Encoding.ASCII.GetBytes("LINE ONE" & vbCr & "LINE TWO" & vbCr))}))
-        File.WriteAllBytes(Folder & "tape.t64", T64("TAPE", Hello))
+        File.WriteAllBytes(Folder & "tape.t64", T64(("TAPE", Hello), ("LATER", Other), ("FIRST", Basic(&H801, {10, &H80}))))
         Using Archive As New ZipArchive(File.Create(Folder & "arch.zip"), ZipArchiveMode.Create)
             Using Entry As Stream = Archive.CreateEntry("inner/hello2.prg").Open
                 Entry.Write(Hello, 0, Hello.Length)
@@ -28,7 +28,7 @@ Public Class FileCommandTests
         End Using
         AddFile("hello.prg", FileType.PRG, "", "hello.PRG")
         AddFile("game.d64", FileType.D64, "", "HELLO.PRG", "OTHER.PRG", "NOTES.SEQ")
-        AddFile("tape.t64", FileType.T64, "", "TAPE.PRG")
+        AddFile("tape.t64", FileType.T64, "", "TAPE.PRG", "LATER.PRG", "FIRST.PRG")
         AddFile("arch.zip", FileType.PRG, "inner\hello2.prg", "hello2.PRG")
         ' A temp folder of the run's own, as the options set it: other programs empty the shared one.
         If Not Config("TempPath").Value.StartsWith(WorkPath) Then UI(Sub() CallPrivate(Main, "CreateTempPath", WorkPath))
@@ -222,12 +222,13 @@ Public Class FileCommandTests
     <Fact> Public Sub ExtractPRGSavesTheProgramsOfTheImages()
         Dim Target As String = NewFolder("extract" & Guid.NewGuid.ToString("N").Substring(0, 6))
         SelectRows("MainFileList", "tFilename", "game.d64", "tape.t64")
-        Assert.Contains("Anzahl Dateien: 4", RunJob("EXTRACTPRG", Target, "cmdRecoverPath"))
+        Assert.Contains("Anzahl Dateien: 6", RunJob("EXTRACTPRG", Target, "cmdRecoverPath"))
         WaitFor(Function() File.ReadAllText(WorkPath & "stub.log").Contains("explorer" & vbTab & Target & vbTab))
         Assert.Equal(Hello, File.ReadAllBytes(Target & "game.d64/HELLO.prg"))
         Assert.Equal(Other, File.ReadAllBytes(Target & "game.d64/OTHER.prg"))
         Assert.Equal("LINE ONE" & vbCr & "LINE TWO" & vbCr, File.ReadAllText(Target & "game.d64/NOTES.seq"))
         Assert.Equal(Hello, File.ReadAllBytes(Target & "tape.t64/TAPE.prg"))
+        Assert.Equal(Other, File.ReadAllBytes(Target & "tape.t64/LATER.prg"))
     End Sub
 
     <Fact> Public Sub CompareTellsEqualAndDifferentPrograms()
@@ -420,15 +421,22 @@ Public Class FileCommandTests
     End Function
 
     ''' <summary>
-    ''' A T64 tape with one program, its load address in the entry and its data after the directory.
+    ''' A T64 tape listing the programs in the order given, each with its load address in the entry;
+    ''' after the directory come the last program's data, then the others' in order.
     ''' </summary>
-    Private Shared Function T64(Name As String, Program As Byte()) As Byte()
-        Dim Tape(95 + Program.Length - 2) As Byte
+    Private Shared Function T64(ParamArray Programs As (Name As String, Data As Byte())()) As Byte()
+        Dim Tape(63 + 32 * Programs.Length + Programs.Sum(Function(Program) Program.Data.Length - 2)) As Byte
         Text.Encoding.ASCII.GetBytes("C64 tape image file").CopyTo(Tape, 0)
-        Tape(34) = 1 : Tape(36) = 1
-        Tape(64) = 1 : Tape(65) = &H82 : Tape(66) = Program(0) : Tape(67) = Program(1) : Tape(72) = 96
-        Text.Encoding.ASCII.GetBytes(Name.PadRight(16)).CopyTo(Tape, 80)
-        Array.Copy(Program, 2, Tape, 96, Program.Length - 2)
+        Tape(34) = CByte(Programs.Length) : Tape(36) = CByte(Programs.Length)
+        Dim Start As Integer = 64 + 32 * Programs.Length
+        For Each i As Integer In {Programs.Length - 1}.Concat(Enumerable.Range(0, Programs.Length - 1))
+            Dim Entry As Integer = 64 + 32 * i, Data As Byte() = Programs(i).Data
+            Tape(Entry) = 1 : Tape(Entry + 1) = &H82 : Tape(Entry + 2) = Data(0) : Tape(Entry + 3) = Data(1)
+            BitConverter.GetBytes(Start).CopyTo(Tape, Entry + 8)
+            Text.Encoding.ASCII.GetBytes(Programs(i).Name.PadRight(16)).CopyTo(Tape, Entry + 16)
+            Array.Copy(Data, 2, Tape, Start, Data.Length - 2)
+            Start += Data.Length - 2
+        Next
         Return Tape
     End Function
 
