@@ -78,13 +78,14 @@ Partial Module modDB
 
     ''' <summary>
     ''' Reads key lpKeyName of section [lpApplicationName] of an ini file into lpReturnedString;
-    ''' returns the length written, the default when the key is missing.
+    ''' returns the length written, the default when the key is missing. The ini is read in the
+    ''' Windows code page, as the ANSI call does.
     ''' </summary>
     Public Function GetPrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String,
                                             ByRef lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
         Dim Value As String = lpDefault, Section As String = ""
         If File.Exists(LocalPath(lpFileName)) Then
-            For Each Line As String In File.ReadAllLines(LocalPath(lpFileName), Encoding.Default)
+            For Each Line As String In File.ReadAllLines(LocalPath(lpFileName), Encoding.GetEncoding(1252))
                 Line = Line.Trim
                 If Line.StartsWith("[") AndAlso Line.EndsWith("]") Then
                     Section = Line.Substring(1, Line.Length - 2)

@@ -63,13 +63,13 @@ Public Class StartExitTests
         Dim Ini As String = NewFolder("ini") & "C64-Archiv.ini"
         File.WriteAllLines(Ini, {"[MAIN]", "FontSize=9", "RefreshC64Files=1", "SkipZipSize=30",
                                  "Database=C:\Archiv\Old.db", "Database2=C:\Archiv\Games.db", "Dialog=C:\Games\",
-                                 "FilterName1=Disks", "FilterDef1=IFILETYPE!@!=!@!1!@!AND@@@TFILE!@!( )!@!hero!@!OR",
+                                 "FilterName1=Disks für Spiele", "FilterDef1=IFILETYPE!@!=!@!1!@!AND@@@TFILE!@!( )!@!hero!@!OR",
                                  "[EMULATORS]", "EmulName1=VICE", "EmulType1=1", "EmulPath1=C:\Vice\x64.exe", "EmulAktiv1=True",
                                  "EmulName2=CCS", "EmulType2=2", "EmulPath2=C:\CCS\ccs64.exe", "EmulAktiv2=False",
                                  "[PROFILS]", "ProfilCount=2",
                                  "ProfilEmul1=1", "ProfilName1=Autostart", "ProfilAktiv1=True", "ProfilOptions1=-autostart usetempfile.d64=@=1@@@-warp=@=0",
                                  "ProfilEmul2=2", "ProfilName2=Run", "ProfilAktiv2=False", "ProfilOptions2=-run=@=1",
-                                 "[EXTENSIONS]", ".D64=1", ".T64=2"})
+                                 "[EXTENSIONS]", ".D64=1", ".T64=2"}, Text.Encoding.GetEncoding(1252))
         ' The current settings are saved and read back afterwards, as Sub Main reads them.
         UI(Sub()
                Assert.True(SaveXMlFile())
@@ -94,7 +94,7 @@ Public Class StartExitTests
                      "CCS:C:\CCS\ccs64.exe:False:Run:False:-run=True", Emulators)
         Assert.Equal("9;1;30;C:\Games\", Settings)
         Assert.Matches("^1\\\d+\\1;2\\\d+\\1$", Starts)
-        Assert.Equal("Disks", Filter.Name)
+        Assert.Equal("Disks für Spiele", Filter.Name)
         Assert.Equal({":iFiletype:=:D64", "or:tFilename:" & FilterCompare(FilterCondition.Enthalten) & ":HERO"},
                      Filter.Items.Values.Select(Function(i) i.Join & ":" & i.Field & ":" & i.Compare & ":" & i.Value))
     End Sub
