@@ -438,11 +438,13 @@ Public Class frmFilter
     Private Sub dvFilter_CellLeave(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dvFilter.CellLeave
         If e.ColumnIndex = FILTER_COL.VALUE Then
             If Not cboDGV Is Nothing Then
-                If String.IsNullOrWhiteSpace(cboDGV.Text) Then
+                ' Mono has ended the edit and emptied the editing control by now; the cell holds the text.
+                Dim tText As String = If(dvFilter.IsCurrentCellInEditMode, cboDGV.Text, CStr(dvFilter.Item(e.ColumnIndex, e.RowIndex).Value))
+                If String.IsNullOrWhiteSpace(tText) Then
                     dvFilter.Item(e.ColumnIndex, e.RowIndex).Value = ""
                 Else
                     Dim tString As String
-                    tString = cboDGV.Text
+                    tString = tText
                     Select Case TranslateToGerman(dvFilter(FILTER_COL.FIELD, e.RowIndex).Value.ToString).ToUpper
                         Case "FILETYP"
                             ' File types come from a fixed list, so there is nothing to add.
@@ -471,6 +473,14 @@ Public Class frmFilter
 
     Private Sub dvFilter_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles dvFilter.CurrentCellDirtyStateChanged
         FilterPosChange()
+    End Sub
+
+    ''' <summary>
+    ''' Mono's combo box cells raise no CurrentCellDirtyStateChanged: a condition edited by the user
+    ''' is seen when it is committed to the current cell. Row 0's hidden join is left out.
+    ''' </summary>
+    Private Sub dvFilter_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dvFilter.CellValueChanged
+        If dvFilter.CurrentCell IsNot Nothing AndAlso dvFilter.CurrentCell.RowIndex = e.RowIndex AndAlso dvFilter.CurrentCell.ColumnIndex = e.ColumnIndex AndAlso (e.RowIndex > 0 OrElse e.ColumnIndex > FILTER_COL.JOIN) Then FilterPosChange()
     End Sub
 
 

@@ -208,6 +208,43 @@ Public Class BrowseTests
         Assert.Empty(Messages)
     End Sub
 
+    <Fact> Public Sub FilterConditionsEditedInTheGridAreSaved()
+        Dim Saved As SortedList = Config.Filters
+        Run(Sub() CallPrivate(Main, "DoFilter", "2"))
+        Main.BeginInvoke(Sub() CallPrivate(Main, "DoFilter", "EditFilter"))
+        WaitFor(Function() OpenForm("frmFilter") IsNot Nothing)
+        Dim Editor As frmFilter = DirectCast(OpenForm("frmFilter"), frmFilter)
+        Dim Applicable As Boolean = UI(Function()
+               With Editor.dvFilter
+                   ' "Kassetten": PRG chosen in place of TAP, then another cell clicked.
+                   .Focus()
+                   .CurrentCell = .Item(4, 0)
+                   DirectCast(.EditingControl, ComboBox).SelectedItem = "PRG"
+                   .CurrentCell = .Item(3, 0)
+                   Return Editor.cmdApply.Enabled
+               End With
+           End Function)
+        UI(Sub()
+               With Editor.dvFilter
+                   ' A new row for the C64 file name, whose value is typed.
+                   Editor.cmdNewPos.PerformClick()
+                   DirectCast(.EditingControl, ComboBox).SelectedItem = TranslateText("C64-Datei")
+                   CallPrivate(Editor, "FieldComboChanged", .EditingControl, EventArgs.Empty)
+                   .CurrentCell = .Item(4, 1)
+                   .EditingControl.Focus()
+                   SendKeys.SendWait("HERO")
+                   .CurrentCell = .Item(3, 1)
+               End With
+               Editor.cmdOK.PerformClick()
+           End Sub)
+        WaitFor(Function() OpenForm("frmFilter") Is Nothing)
+        Assert.True(Applicable)
+        Assert.Equal({":iFiletype:=:PRG", "and:tProgram:" & FilterCompare(0) & ":HERO"},
+                     CType(Config.Filters(2), clsFilter).Items.Values.Select(Function(i) i.Join & ":" & i.Field & ":" & i.Compare & ":" & i.Value))
+        Config.Filters = Saved
+        Run(Sub() CallPrivate(Main, "DoFilter", "NoFilter"))
+    End Sub
+
     <Fact> Public Sub ViewsAndColumns()
         Run(Sub()
                 Main.mnuSplitLists.PerformClick()
