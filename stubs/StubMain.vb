@@ -43,6 +43,26 @@ Module StubMain
         Return tPath.Replace("\", "/")
     End Function
 
+    ''' <summary>
+    ''' Runs a Debian program with these arguments, each quoted for Mono's command-line split (which keeps
+    ''' single-quoted text as it is); its output and exit code pass through. Its input is closed, so that a
+    ''' prompt fails instead of waiting.
+    ''' </summary>
+    Friend Function HandOn(Program As String, args As IEnumerable(Of String)) As Integer
+        Using Tool As New Process
+            With Tool.StartInfo
+                .FileName = Program
+                .Arguments = String.Join(" ", args.Select(Function(Arg) "'" & Arg.Replace("'", "'\''") & "'"))
+                .UseShellExecute = False
+                .RedirectStandardInput = True
+            End With
+            Tool.Start()
+            Tool.StandardInput.Close()
+            Tool.WaitForExit()
+            Return Tool.ExitCode
+        End Using
+    End Function
+
     Friend Function ProgramDir() As String
         Return Path.GetDirectoryName(LinuxPath(Reflection.Assembly.GetEntryAssembly().Location))
     End Function
