@@ -78,11 +78,13 @@ Public Class ImportTests
         For Part As Integer = 2 To 4
             File.WriteAllBytes(Folder & Part & "!zipgame", {0, 4})
         Next
+        File.WriteAllBytes(Folder & "packed.arc", Arc({("ARCONE", "P", 600), ("ARCTWO", "S", 100)}))
         File.WriteAllBytes(Folder & "copy.nib", New Byte(8191) {})
         File.WriteAllBytes(Folder & "packed.sfx", New Byte(999) {})
         Dim Lines As List(Of String) = RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_ImportFolder, Folder))
-        Assert.Equal({Folder & "1!zipgame|zipgame|29|ZIPPED DISK"}, Rows("Select tPath,tFileName,iFileType,tImage From MainFiles"))
-        Assert.Equal({"ZIPPED|PRG|3"}, Rows("Select tProgram,tExtension,iSize From C64Files"))
+        Assert.Equal({Folder & "1!zipgame|29", Folder & "packed.arc|34"}, Rows("Select tPath,iFileType From MainFiles order by tPath"))
+        Assert.Equal({"packed.arc|ARCONE|PRG|3", "packed.arc|ARCTWO|SEQ|1", "zipgame|ZIPPED|PRG|3"},
+                     Rows("Select tFileName,tProgram,tExtension,iSize From C64Files as C, MainFiles as F where C.MainFiles_ID=F.ID order by tFileName,iIndex"))
         Assert.Contains(Lines, Function(Line) Line.StartsWith("nibconv: not a G64 image") AndAlso Line.Contains(": " & Folder & "copy.nib ("))
         Assert.Contains("Kein korrektes 'SFX'-File: " & Folder & "packed.sfx", Lines)
     End Sub
@@ -262,6 +264,26 @@ Public Class ImportTests
         Dim Archive As New List(Of Byte)(Latin1(Text.ToString.PadRight(254, ChrW(0))))
         For Each Entry In Files
             Archive.AddRange(New Byte(((Entry.Length + 253) \ 254) * 254 - 1) {})
+        Next
+        Return Archive.ToArray
+    End Function
+
+    ''' <summary>
+    ''' A C64 ARC of version 2 with its files (name, type letter, length) stored: per file a header
+    ''' (version, mode 0, checksum, length in three bytes, blocks of 254 bytes the entry takes, type,
+    ''' name length, name, record length, date) and the data (byte i is i mod 256), the entry padded to
+    ''' whole blocks. The checksum adds each byte XOR its position counted from 1 (mod 256).
+    ''' </summary>
+    Private Shared Function Arc(Files As (Name As String, Type As String, Length As Integer)()) As Byte()
+        Dim Archive As New List(Of Byte)
+        For Each Entry In Files
+            Dim Data As Byte() = Enumerable.Range(0, Entry.Length).Select(Function(i) CByte(i And 255)).ToArray
+            Dim Sum As Integer = Enumerable.Range(0, Entry.Length).Sum(Function(i) Data(i) Xor ((i + 1) And 255)) And &HFFFF
+            Dim Blocks As Integer = (14 + Entry.Name.Length + Entry.Length + 253) \ 254
+            Archive.AddRange(New Byte() {2, 0, CByte(Sum And 255), CByte(Sum >> 8), CByte(Entry.Length And 255), CByte(Entry.Length >> 8), 0, CByte(Blocks), 0})
+            Archive.AddRange(Latin1(Entry.Type & ChrW(Entry.Name.Length) & Entry.Name & ChrW(254) & ChrW(0) & ChrW(0)))
+            Archive.AddRange(Data)
+            Archive.AddRange(New Byte(Blocks * 254 - 14 - Entry.Name.Length - Entry.Length - 1) {})
         Next
         Return Archive.ToArray
     End Function
