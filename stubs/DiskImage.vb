@@ -1,6 +1,6 @@
 ' Disk images for the c1541.exe and nibconv.exe stand-ins: a D64 (35 or 40 tracks, with or without error
-' bytes), D71 or D81 held in memory with its directory and file chains, files written into a new D64
-' (block allocation and BAM as the 1541 keeps them), and a G64 (GCR) image decoded to a D64.
+' bytes), D71 or D81 held in memory with its directory and file chains, a new empty D64 (BAM as the 1541
+' keeps it), and a G64 (GCR) image decoded to a D64.
 Imports System.IO
 
 Class DiskImage
@@ -8,7 +8,6 @@ Class DiskImage
     Public Data As Byte()
     Public Tracks As Integer
     Private ReadOnly D81 As Boolean
-    Private FileTrack As Integer = 17, FileSector As Integer = -1
 
     Public Sub New(Tracks As Integer, Optional D81 As Boolean = False)
         Me.Tracks = Tracks
@@ -145,86 +144,6 @@ Class DiskImage
             Blocks += 1
         End While
         Return Content.ToArray
-    End Function
-
-    ''' <summary>
-    ''' Writes a closed file of the given type into this D64 with a new directory entry.
-    ''' </summary>
-    Public Sub WriteFile(Name As Byte(), FileType As Integer, Content As Byte())
-        Dim BlockCount As Integer = Math.Max(1, (Content.Length + 253) \ 254)
-        Dim Sectors As New List(Of Integer())
-        For i As Integer = 1 To BlockCount
-            Sectors.Add(AllocateSector())
-        Next
-        For i As Integer = 0 To BlockCount - 1
-            Dim Block As Integer = Offset(Sectors(i)(0), Sectors(i)(1))
-            Dim Length As Integer = Math.Min(254, Content.Length - i * 254)
-            Array.Copy(Content, i * 254, Data, Block + 2, Length)
-            If i < BlockCount - 1 Then
-                Data(Block) = CByte(Sectors(i + 1)(0))
-                Data(Block + 1) = CByte(Sectors(i + 1)(1))
-            Else
-                Data(Block) = 0
-                Data(Block + 1) = CByte(Length + 1)
-            End If
-        Next
-
-        Dim Entry As Integer = FreeEntry()
-        Data(Entry + 2) = CByte(&H80 Or FileType)
-        Data(Entry + 3) = CByte(Sectors(0)(0))
-        Data(Entry + 4) = CByte(Sectors(0)(1))
-        For i As Integer = 0 To 15
-            Data(Entry + 5 + i) = If(i < Name.Length, Name(i), CByte(&HA0))
-        Next
-        Data(Entry + 30) = CByte(BlockCount And 255)
-        Data(Entry + 31) = CByte(BlockCount >> 8)
-    End Sub
-
-    ''' <summary>
-    ''' Next free block outward from the directory (tracks 17 to 1, then 19 to 35), ten sectors on
-    ''' from the last one on the same track.
-    ''' </summary>
-    Private Function AllocateSector() As Integer()
-        Dim Order As List(Of Integer) = Enumerable.Range(1, 17).Reverse.Concat(Enumerable.Range(19, Tracks - 18)).ToList
-        For i As Integer = Order.IndexOf(FileTrack) To Order.Count - 1
-            Dim Track As Integer = Order(i), Count As Integer = SectorsPerTrack(Track)
-            Dim Start As Integer = If(Track = FileTrack AndAlso FileSector >= 0, FileSector + 10, 0)
-            For k As Integer = 0 To Count - 1
-                Dim Sector As Integer = (Start + k) Mod Count
-                If IsFree(Track, Sector) Then
-                    SetFree(Track, Sector, False)
-                    FileTrack = Track
-                    FileSector = Sector
-                    Return {Track, Sector}
-                End If
-            Next
-        Next
-        Throw New IOException("disk full")
-    End Function
-
-    ''' <summary>
-    ''' The first empty directory entry; a full directory gets a new block on track 18, three sectors on.
-    ''' </summary>
-    Private Function FreeEntry() As Integer
-        Dim LastBlock As Integer
-        For Each Entry As Integer In Entries()
-            If Data(Entry + 2) = 0 Then Return Entry
-            LastBlock = Entry - Entry Mod 256
-        Next
-        Dim LastSector As Integer = (LastBlock - Offset(18, 0)) \ 256
-        For k As Integer = 0 To 18
-            Dim Sector As Integer = (LastSector + 3 + k) Mod 19
-            If IsFree(18, Sector) Then
-                SetFree(18, Sector, False)
-                Data(LastBlock) = 18
-                Data(LastBlock + 1) = CByte(Sector)
-                Dim NewBlock As Integer = Offset(18, Sector)
-                Array.Clear(Data, NewBlock, 256)
-                Data(NewBlock + 1) = &HFF
-                Return NewBlock
-            End If
-        Next
-        Throw New IOException("directory full")
     End Function
 
     Private Function IsFree(Track As Integer, Sector As Integer) As Boolean

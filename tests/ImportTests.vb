@@ -68,16 +68,7 @@ Public Class ImportTests
     End Sub
 
     <Fact> Public Sub ConvertersMakeAD64OrReportWhyNot()
-        Dim Disk As Byte() = D64("ZIPPED DISK", {(&H82, "ZIPPED", 3)})
-        ' Zipcode part 1: load address, disk ID, then track 18 sectors 0 and 1 stored plain.
-        Dim Part1 As New List(Of Byte)({0, 4, 65, 66, 18, 0})
-        Part1.AddRange(Disk.Skip(Track18).Take(256))
-        Part1.AddRange({18, 1})
-        Part1.AddRange(Disk.Skip(Track18 + 256).Take(256))
-        File.WriteAllBytes(Folder & "1!zipgame", Part1.ToArray)
-        For Part As Integer = 2 To 4
-            File.WriteAllBytes(Folder & Part & "!zipgame", {0, 4})
-        Next
+        ZipCode(Folder, "zipgame", D64("ZIPPED DISK", {(&H82, "ZIPPED", 3)}))
         File.WriteAllBytes(Folder & "packed.arc", Arc({("ARCONE", "P", 600), ("ARCTWO", "S", 100)}))
         File.WriteAllBytes(Folder & "copy.nib", New Byte(8191) {})
         File.WriteAllBytes(Folder & "packed.sfx", New Byte(999) {})
@@ -173,7 +164,7 @@ Public Class ImportTests
         Image(Track18 + 1) = 1
         Image(Track18 + 2) = &H41
         For Track As Integer = 1 To 35
-            Image(Track18 + Track * 4) = CByte(If(Track <= 17, 21, If(Track <= 24, 19, If(Track <= 30, 18, 17))) - If(Track = 18, 2, 0))
+            Image(Track18 + Track * 4) = CByte(SectorsPerTrack(Track) - If(Track = 18, 2, 0))
         Next
         Image(Track18 + 4) = CByte(21 - All.Sum(Function(Entry) Entry.Blocks))
         ' A D71 counts tracks 36 to 70 from byte 221 on, its directory track 53 left out.
@@ -193,6 +184,10 @@ Public Class ImportTests
             Image(Entry + 30) = CByte(All(i).Blocks)
         Next
         Return Image
+    End Function
+
+    Private Shared Function SectorsPerTrack(Track As Integer) As Integer
+        Return If(Track <= 17, 21, If(Track <= 24, 19, If(Track <= 30, 18, 17)))
     End Function
 
     ''' <summary>
@@ -267,6 +262,26 @@ Public Class ImportTests
         Next
         Return Archive.ToArray
     End Function
+
+    ''' <summary>
+    ''' A Zipcode set of a 35-track D64, the parts 1!Name to 4!Name holding tracks 1-8, 9-16, 17-25 and
+    ''' 26-35: a load address (part 1 also the disk ID), then each sector stored plain as track, sector
+    ''' and its 256 bytes.
+    ''' </summary>
+    Private Shared Sub ZipCode(Folder As String, Name As String, Disk As Byte())
+        Dim Block As Integer = 0
+        For Part As Integer = 1 To 4
+            Dim Zip As New List(Of Byte)(New Byte() {0, 4, 65, 66}.Take(If(Part = 1, 4, 2)))
+            For Track As Integer = {1, 9, 17, 26}(Part - 1) To {8, 16, 25, 35}(Part - 1)
+                For Sector As Integer = 0 To SectorsPerTrack(Track) - 1
+                    Zip.AddRange({CByte(Track), CByte(Sector)})
+                    Zip.AddRange(New ArraySegment(Of Byte)(Disk, Block, 256))
+                    Block += 256
+                Next
+            Next
+            File.WriteAllBytes(Folder & Part & "!" & Name, Zip.ToArray)
+        Next
+    End Sub
 
     ''' <summary>
     ''' A C64 ARC of version 2 with its files (name, type letter, length) stored: per file a header
