@@ -68,21 +68,14 @@ Public Class ImportTests
     End Sub
 
     <Fact> Public Sub ConvertersMakeAD64OrReportWhyNot()
-        Dim Disk As Byte() = D64("ZIPPED DISK", {(&H82, "ZIPPED", 3)})
-        ' Zipcode part 1: load address, disk ID, then track 18 sectors 0 and 1 stored plain.
-        Dim Part1 As New List(Of Byte)({0, 4, 65, 66, 18, 0})
-        Part1.AddRange(Disk.Skip(Track18).Take(256))
-        Part1.AddRange({18, 1})
-        Part1.AddRange(Disk.Skip(Track18 + 256).Take(256))
-        File.WriteAllBytes(Folder & "1!zipgame", Part1.ToArray)
-        For Part As Integer = 2 To 4
-            File.WriteAllBytes(Folder & Part & "!zipgame", {0, 4})
-        Next
+        ZipCode(Folder, "zipgame", D64("ZIPPED DISK", {(&H82, "ZIPPED", 3)}))
+        File.WriteAllBytes(Folder & "packed.arc", Arc({("ARCONE", "P", 600), ("ARCTWO", "S", 100)}))
         File.WriteAllBytes(Folder & "copy.nib", New Byte(8191) {})
         File.WriteAllBytes(Folder & "packed.sfx", New Byte(999) {})
         Dim Lines As List(Of String) = RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_ImportFolder, Folder))
-        Assert.Equal({Folder & "1!zipgame|zipgame|29|ZIPPED DISK"}, Rows("Select tPath,tFileName,iFileType,tImage From MainFiles"))
-        Assert.Equal({"ZIPPED|PRG|3"}, Rows("Select tProgram,tExtension,iSize From C64Files"))
+        Assert.Equal({Folder & "1!zipgame|29", Folder & "packed.arc|34"}, Rows("Select tPath,iFileType From MainFiles order by tPath"))
+        Assert.Equal({"packed.arc|ARCONE|PRG|3", "packed.arc|ARCTWO|SEQ|1", "zipgame|ZIPPED|PRG|3"},
+                     Rows("Select tFileName,tProgram,tExtension,iSize From C64Files as C, MainFiles as F where C.MainFiles_ID=F.ID order by tFileName,iIndex"))
         Assert.Contains(Lines, Function(Line) Line.StartsWith("nibconv: not a G64 image") AndAlso Line.Contains(": " & Folder & "copy.nib ("))
         Assert.Contains("Kein korrektes 'SFX'-File: " & Folder & "packed.sfx", Lines)
     End Sub
@@ -171,7 +164,7 @@ Public Class ImportTests
         Image(Track18 + 1) = 1
         Image(Track18 + 2) = &H41
         For Track As Integer = 1 To 35
-            Image(Track18 + Track * 4) = CByte(If(Track <= 17, 21, If(Track <= 24, 19, If(Track <= 30, 18, 17))) - If(Track = 18, 2, 0))
+            Image(Track18 + Track * 4) = CByte(SectorsPerTrack(Track) - If(Track = 18, 2, 0))
         Next
         Image(Track18 + 4) = CByte(21 - All.Sum(Function(Entry) Entry.Blocks))
         ' A D71 counts tracks 36 to 70 from byte 221 on, its directory track 53 left out.
@@ -191,6 +184,10 @@ Public Class ImportTests
             Image(Entry + 30) = CByte(All(i).Blocks)
         Next
         Return Image
+    End Function
+
+    Private Shared Function SectorsPerTrack(Track As Integer) As Integer
+        Return If(Track <= 17, 21, If(Track <= 24, 19, If(Track <= 30, 18, 17)))
     End Function
 
     ''' <summary>
@@ -262,6 +259,46 @@ Public Class ImportTests
         Dim Archive As New List(Of Byte)(Latin1(Text.ToString.PadRight(254, ChrW(0))))
         For Each Entry In Files
             Archive.AddRange(New Byte(((Entry.Length + 253) \ 254) * 254 - 1) {})
+        Next
+        Return Archive.ToArray
+    End Function
+
+    ''' <summary>
+    ''' A Zipcode set of a 35-track D64, the parts 1!Name to 4!Name holding tracks 1-8, 9-16, 17-25 and
+    ''' 26-35: a load address (part 1 also the disk ID), then each sector stored plain as track, sector
+    ''' and its 256 bytes.
+    ''' </summary>
+    Private Shared Sub ZipCode(Folder As String, Name As String, Disk As Byte())
+        Dim Block As Integer = 0
+        For Part As Integer = 1 To 4
+            Dim Zip As New List(Of Byte)(New Byte() {0, 4, 65, 66}.Take(If(Part = 1, 4, 2)))
+            For Track As Integer = {1, 9, 17, 26}(Part - 1) To {8, 16, 25, 35}(Part - 1)
+                For Sector As Integer = 0 To SectorsPerTrack(Track) - 1
+                    Zip.AddRange({CByte(Track), CByte(Sector)})
+                    Zip.AddRange(New ArraySegment(Of Byte)(Disk, Block, 256))
+                    Block += 256
+                Next
+            Next
+            File.WriteAllBytes(Folder & Part & "!" & Name, Zip.ToArray)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A C64 ARC of version 2 with its files (name, type letter, length) stored: per file a header
+    ''' (version, mode 0, checksum, length in three bytes, blocks of 254 bytes the entry takes, type,
+    ''' name length, name, record length, date) and the data (byte i is i mod 256), the entry padded to
+    ''' whole blocks. The checksum adds each byte XOR its position counted from 1 (mod 256).
+    ''' </summary>
+    Private Shared Function Arc(Files As (Name As String, Type As String, Length As Integer)()) As Byte()
+        Dim Archive As New List(Of Byte)
+        For Each Entry In Files
+            Dim Data As Byte() = Enumerable.Range(0, Entry.Length).Select(Function(i) CByte(i And 255)).ToArray
+            Dim Sum As Integer = Enumerable.Range(0, Entry.Length).Sum(Function(i) Data(i) Xor ((i + 1) And 255)) And &HFFFF
+            Dim Blocks As Integer = (14 + Entry.Name.Length + Entry.Length + 253) \ 254
+            Archive.AddRange(New Byte() {2, 0, CByte(Sum And 255), CByte(Sum >> 8), CByte(Entry.Length And 255), CByte(Entry.Length >> 8), 0, CByte(Blocks), 0})
+            Archive.AddRange(Latin1(Entry.Type & ChrW(Entry.Name.Length) & Entry.Name & ChrW(254) & ChrW(0) & ChrW(0)))
+            Archive.AddRange(Data)
+            Archive.AddRange(New Byte(Blocks * 254 - 14 - Entry.Name.Length - Entry.Length - 1) {})
         Next
         Return Archive.ToArray
     End Function
