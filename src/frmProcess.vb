@@ -89,7 +89,7 @@ Public Class frmProcess
   ''' not started.
   ''' </summary>
   Private Sub cmdStartSearch_Click(sender As Object, e As EventArgs) Handles cmdStartSearch.Click
-    If txtSearch.Text.Trim = "" OrElse BGW.IsBusy Then Exit Sub
+    If txtSearch.Text.Trim = "" Then Exit Sub
     grpSearch.Enabled = False
     Timer1.Start()
     BGW.RunWorkerAsync(txtSearch.Text.Trim)

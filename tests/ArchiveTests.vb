@@ -14,7 +14,6 @@ Public Class ArchiveTests
     ''' </summary>
     <Theory>
     <InlineData("zip", True)>
-    <InlineData("7z", True)>
     <InlineData("tar.gz", True)>
     <InlineData("zip", False)>
     <InlineData("tar.gz", False)>

@@ -361,14 +361,7 @@ Public Class FileCommandTests
     ''' </summary>
     Private Shared Function RunJob(Command As String, Target As String, Optional Button As String = Nothing) As List(Of String)
         Main.BeginInvoke(Sub() CallPrivate(Main, "DoCommand", Command))
-        If Target IsNot Nothing Then
-            WaitFor(Function() FolderDialog() IsNot Nothing)
-            UI(Sub()
-                   Dim Dialog As Form = FolderDialog()
-                   Dialog.Controls.OfType(Of ComboBox).First(Function(Box) Box.Text = Dialog.Text).Text = Target & Dialog.Text
-                   Dialog.Controls.OfType(Of Button).First(Function(Open) Open.Text = "Open").PerformClick()
-               End Sub)
-        End If
+        If Target IsNot Nothing Then ChooseFolder("Ziel-Ordner auswählen", Target)
         WaitFor(Function() OpenForm("frmProcess") IsNot Nothing)
         Dim Process As Form = OpenForm("frmProcess")
         Dim OK As Button = DirectCast(Process.Controls.Find("cmdCancel", True)(0), Button)
@@ -380,10 +373,6 @@ Public Class FileCommandTests
            End Sub)
         WaitFor(Function() OpenForm("frmProcess") Is Nothing)
         Return Lines
-    End Function
-
-    Private Shared Function FolderDialog() As Form
-        Return Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(Dialog) Dialog.Text = "Ziel-Ordner auswählen")
     End Function
 
     Private Shared Sub Click(Dialog As Form, Name As String)

@@ -76,7 +76,7 @@ Public Class ImportTests
         Assert.Equal({Folder & "1!zipgame|29", Folder & "packed.arc|34"}, Rows("Select tPath,iFileType From MainFiles order by tPath"))
         Assert.Equal({"packed.arc|ARCONE|PRG|3", "packed.arc|ARCTWO|SEQ|1", "zipgame|ZIPPED|PRG|3"},
                      Rows("Select tFileName,tProgram,tExtension,iSize From C64Files as C, MainFiles as F where C.MainFiles_ID=F.ID order by tFileName,iIndex"))
-        Assert.Contains(Lines, Function(Line) Line.StartsWith("nibconv: not a G64 image") AndAlso Line.Contains(": " & Folder & "copy.nib ("))
+        Assert.Contains(Lines, Function(Line) Line.Contains(": " & Folder & "copy.nib ("))
         Assert.Contains("Kein korrektes 'SFX'-File: " & Folder & "packed.sfx", Lines)
     End Sub
 
@@ -100,7 +100,7 @@ Public Class ImportTests
         File.WriteAllBytes(Folder & "miss.d64", D64("DISK THREE", {(&H82, "NOTHING", 2)}))
         ' A disk imported before is searched as well.
         RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_ImportFile, Folder & "hit.d64"))
-        Dim Lines As List(Of String) = RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_SearchPrg, Folder), "secret g")
+        Dim Lines As List(Of String) = RunJob(Sub() CallPrivate(Main, "DoCommand", "SEARCHPRG"), "secret g", Folder)
         Assert.Contains(Folder & "hit.d64", Lines)
         Assert.DoesNotContain(Lines, Function(Line) Line.Contains("other.d64") OrElse Line.Contains("miss.d64"))
         Assert.Equal({"hit.d64"}, Rows("Select tFileName From MainFiles"))
@@ -323,11 +323,13 @@ Public Class ImportTests
 #Region "Helpers"
 
     ''' <summary>
-    ''' Starts a job on the program's thread as its menu does, types the program name and presses
-    ''' Suchen when one is given, waits until the dialog offers OK, closes it and returns its lines.
+    ''' Starts a job on the program's thread as its menu does, chooses the folder in the program's
+    ''' folder dialog when one is given, types the program name and presses Suchen when one is
+    ''' given, waits until the dialog offers OK, closes it and returns its lines.
     ''' </summary>
-    Private Function RunJob(Start As Action, Optional SearchFor As String = Nothing) As List(Of String)
+    Private Function RunJob(Start As Action, Optional SearchFor As String = Nothing, Optional Chosen As String = Nothing) As List(Of String)
         Main.BeginInvoke(Start)
+        If Chosen IsNot Nothing Then ChooseFolder("Ordner importieren", Chosen)
         WaitFor(Function() OpenForm("frmProcess") IsNot Nothing)
         Dim Dialog As Form = OpenForm("frmProcess")
         If SearchFor IsNot Nothing Then

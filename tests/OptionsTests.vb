@@ -50,6 +50,8 @@ Public Class StartExitTests
         File.Delete(WorkPath & "C64-Archiv.cfg")
         UI(Sub()
                Config("TempPath").Value = Temp
+               Config("CacheLimit").Value = "800"
+               Config.Folders.Add("C:\Games\")
                CallPrivate(Main, "frmMain_FormClosing", Main, New FormClosingEventArgs(CloseReason.UserClosing, False))
                CallPrivate(Main, "frmMain_FormClosed", Main, New FormClosedEventArgs(CloseReason.UserClosing))
                Config("TempPath").Value = OldTemp
@@ -57,6 +59,14 @@ Public Class StartExitTests
         Assert.Equal({"Databases", "Filetypes", "Folders", "Main", "Lists", "Programs", "Filters", "Windows"},
                      XDocument.Load(WorkPath & "C64-Archiv.cfg").Root.Elements.Select(Function(e) e.Name.LocalName))
         Assert.Empty(Directory.GetFileSystemEntries(Temp))
+        ' The next start reads them back, as Sub Main does.
+        UI(Sub()
+               Config("CacheLimit").Value = "500"
+               ClearSettings()
+               Assert.True(CallPrivate(GetType(modMain), "ReadXMlFile"))
+           End Sub)
+        Assert.Equal("800", Config("CacheLimit").Value)
+        Assert.Contains("C:\Games\", Config.Folders.Cast(Of String))
     End Sub
 
     <Fact> Public Sub OldIniIsTakenOver()

@@ -103,6 +103,19 @@ Friend Module ProgramFixture
     End Function
 
     ''' <summary>
+    ''' Answers a folder dialog of the program, an open-file dialog whose file name is preset to its
+    ''' Title: Folder typed before that name, then Open.
+    ''' </summary>
+    Public Sub ChooseFolder(Title As String, Folder As String)
+        WaitFor(Function() Application.OpenForms.Cast(Of Form).Any(Function(Dialog) Dialog.Text = Title))
+        UI(Sub()
+               Dim Dialog As Form = Application.OpenForms.Cast(Of Form).First(Function(f) f.Text = Title)
+               Dialog.Controls.OfType(Of ComboBox).First(Function(Box) Box.Text = Title).Text = Folder & Title
+               Dialog.Controls.OfType(Of Button).First(Function(Open) Open.Text = "Open").PerformClick()
+           End Sub)
+    End Sub
+
+    ''' <summary>
     ''' A new empty folder for one test.
     ''' </summary>
     Public Function NewFolder(ByVal Name As String) As String

@@ -1,19 +1,33 @@
 ''' <summary>
-''' Issue 2: the program starts, makes and opens a new database, and keeps its settings in
-''' C64-Archiv.cfg.
+''' Issue 2: the program starts with its window laid out, and makes and opens a new database.
 ''' </summary>
 Public Class StartupTests
 
     <Fact> Public Sub NewDatabaseIsCreatedAndOpened()
         Dim DBPath As String = NewFolder("newdb") & "Archiv.db"
-        Dim Opened As Boolean = UI(Function() CBool(CallPrivate(Main, "OpenDatabase", CreateNewDB(DBPath, NewDBMode.NewDB_All, False))))
-        Assert.True(Opened)
-        Assert.Equal(DBPath, UI(Function() Config("DBPath").Value))
+        Main.BeginInvoke(Sub() CallPrivate(Main, "DoCommand", "NEWDB"))
+        ' The save dialog: the new file's path typed as its name, then Save.
+        WaitFor(Function() Application.OpenForms.Cast(Of Form).Any(Function(Dialog) Dialog.Text = "Neue Datenbank erstellen"))
+        UI(Sub()
+               Dim Dialog As Form = Application.OpenForms.Cast(Of Form).First(Function(f) f.Text = "Neue Datenbank erstellen")
+               Dialog.Controls.OfType(Of ComboBox).First(Function(Box) Box.GetType Is GetType(ComboBox) AndAlso Box.Text = "").Text = DBPath
+               Dialog.Controls.OfType(Of Button).First(Function(Save) Save.Text = "Save").PerformClick()
+           End Sub)
+        WaitFor(Function() UI(Function() Config("DBPath").Value) = DBPath)
         Using Connection As New System.Data.SQLite.SQLiteConnection(ConnectionPath)
             Connection.Open()
             Assert.Equal(GetVersion(), GetValue("Select mConfig from Config where tItem='Version'", Connection).ToString)
         End Using
         Assert.StartsWith("4.5.", GetVersion())
+    End Sub
+
+    <Fact> Public Sub InfoShowsTheVersion()
+        Main.BeginInvoke(Sub() CallPrivate(Main, "DoCommand", "INFO"))
+        WaitFor(Function() OpenForm("frmInfo") IsNot Nothing AndAlso UI(Function() OpenForm("frmInfo").Text) <> "")
+        Dim Caption As String = UI(Function() OpenForm("frmInfo").Text)
+        UI(Sub() DirectCast(OpenForm("frmInfo"), frmInfo).cmdOK.PerformClick())
+        WaitFor(Function() OpenForm("frmInfo") Is Nothing)
+        Assert.StartsWith("C64-Archiv " & GetVersion(), Caption)
     End Sub
 
     <Fact> Public Sub SidebarFillsTheWindowSizedAtStart()
@@ -22,20 +36,6 @@ Public Class StartupTests
         Assert.Equal(UI(Function() Main.ClientSize.Height), UI(Function() Main.splitSidebar.Bottom))
         Assert.Equal(UI(Function() Config("SplitPosSidebar").Value), UI(Function() Main.splitSidebar.SplitterDistance.ToString))
         Assert.Equal(UI(Function() Config("SplitPosListsPreview").Value), UI(Function() Main.splitFilesPreview.SplitterDistance.ToString))
-    End Sub
-
-    <Fact> Public Sub SettingsAreWrittenAndReadBack()
-        UI(Sub()
-               Config("CacheLimit").Value = "800"
-               Config.Folders.Add("C:\Games\")
-               Assert.True(SaveXMlFile())
-               Config("CacheLimit").Value = "500"
-               ClearSettings()
-               Assert.True(CallPrivate(GetType(modMain), "ReadXMlFile"))
-           End Sub)
-        Assert.True(File.Exists(WorkPath & "C64-Archiv.cfg"))
-        Assert.Equal("800", Config("CacheLimit").Value)
-        Assert.Equal("C:\Games\", Config.Folders(0).ToString)
     End Sub
 
 End Class
