@@ -100,6 +100,8 @@ Public Class ImportTests
         File.WriteAllBytes(Folder & "miss.d64", D64("DISK THREE", {(&H82, "NOTHING", 2)}))
         ' A disk imported before is searched as well.
         RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_ImportFile, Folder & "hit.d64"))
+        ' The folder dialog opens in the folder imported from last.
+        UI(Sub() Config("ImportFolder").Value = Folder)
         Dim Lines As List(Of String) = RunJob(Sub() CallPrivate(Main, "DoCommand", "SEARCHPRG"), "secret g", Folder)
         Assert.Contains(Folder & "hit.d64", Lines)
         Assert.DoesNotContain(Lines, Function(Line) Line.Contains("other.d64") OrElse Line.Contains("miss.d64"))

@@ -67,6 +67,8 @@ Public Class StartExitTests
            End Sub)
         Assert.Equal("800", Config("CacheLimit").Value)
         Assert.Contains("C:\Games\", Config.Folders.Cast(Of String))
+        ' The folder has no sidebar button, which the folder list's refresh would look for.
+        UI(Sub() Config.Folders.Remove("C:\Games\"))
     End Sub
 
     <Fact> Public Sub OldIniIsTakenOver()
