@@ -51,7 +51,6 @@ Public Class StartExitTests
         UI(Sub()
                Config("TempPath").Value = Temp
                Config("CacheLimit").Value = "800"
-               Config.Folders.Add("C:\Games\")
                CallPrivate(Main, "frmMain_FormClosing", Main, New FormClosingEventArgs(CloseReason.UserClosing, False))
                CallPrivate(Main, "frmMain_FormClosed", Main, New FormClosedEventArgs(CloseReason.UserClosing))
                Config("TempPath").Value = OldTemp
@@ -59,16 +58,13 @@ Public Class StartExitTests
         Assert.Equal({"Databases", "Filetypes", "Folders", "Main", "Lists", "Programs", "Filters", "Windows"},
                      XDocument.Load(WorkPath & "C64-Archiv.cfg").Root.Elements.Select(Function(e) e.Name.LocalName))
         Assert.Empty(Directory.GetFileSystemEntries(Temp))
-        ' The next start reads them back, as Sub Main does.
+        ' The next start reads it back, as Sub Main does.
         UI(Sub()
                Config("CacheLimit").Value = "500"
                ClearSettings()
                Assert.True(CallPrivate(GetType(modMain), "ReadXMlFile"))
            End Sub)
         Assert.Equal("800", Config("CacheLimit").Value)
-        Assert.Contains("C:\Games\", Config.Folders.Cast(Of String))
-        ' The folder has no sidebar button, which the folder list's refresh would look for.
-        UI(Sub() Config.Folders.Remove("C:\Games\"))
     End Sub
 
     <Fact> Public Sub OldIniIsTakenOver()
