@@ -571,9 +571,9 @@ Partial Class frmMain
         ' skipped and keep their designer values.
         Try
             splitSidebar.SplitterDistance = Config("SplitPosSidebar").Value
-            splitMainLists.SplitterDistance = Config("SplitPosMainLists").Value
-            splitMainLists.Orientation = Config("SplitOrientMainLists").Value
             splitFilesPreview.SplitterDistance = Config("SplitPosListsPreview").Value
+            splitMainLists.Orientation = Config("SplitOrientMainLists").Value
+            splitMainLists.SplitterDistance = Config("SplitPosMainLists").Value
             splitPreview.SplitterDistance = Config("SplitPosPreview").Value
         Catch
             'in der IDE tritt wenn das Fenster offen ist ein Fehler auf, daher eine Behlemsloesung

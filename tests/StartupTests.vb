@@ -36,6 +36,22 @@ Public Class StartupTests
         Assert.Equal(UI(Function() Main.ClientSize.Height), UI(Function() Main.splitSidebar.Bottom))
         Assert.Equal(UI(Function() Config("SplitPosSidebar").Value), UI(Function() Main.splitSidebar.SplitterDistance.ToString))
         Assert.Equal(UI(Function() Config("SplitPosListsPreview").Value), UI(Function() Main.splitFilesPreview.SplitterDistance.ToString))
+        ' The lists side by side: their divider stays where it was left, not scaled when the
+        ' preview's divider beside them moves from its designed place to the stored one.
+        Dim Left As String = UI(Function() Config("SplitPosMainLists").Value)
+        UI(Sub()
+               Main.splitFilesPreview.SplitterDistance -= 100
+               Config("SplitOrientMainLists").Value = "1"
+               Config("SplitPosMainLists").Value = "400"
+               CallPrivate(Main, "frmMain_Load", Main, EventArgs.Empty)
+           End Sub)
+        Dim SideBySide As Integer = UI(Function() Main.splitMainLists.SplitterDistance)
+        UI(Sub()
+               Config("SplitOrientMainLists").Value = "0"
+               Config("SplitPosMainLists").Value = Left
+               CallPrivate(Main, "frmMain_Load", Main, EventArgs.Empty)
+           End Sub)
+        Assert.Equal(400, SideBySide)
     End Sub
 
 End Class
