@@ -572,6 +572,7 @@ Partial Class frmMain
         Try
             splitSidebar.SplitterDistance = Config("SplitPosSidebar").Value
             splitFilesPreview.SplitterDistance = Config("SplitPosListsPreview").Value
+            ' The lists fill the preview split's first panel, so their divider follows its width.
             splitMainLists.Orientation = Config("SplitOrientMainLists").Value
             splitMainLists.SplitterDistance = Config("SplitPosMainLists").Value
             splitPreview.SplitterDistance = Config("SplitPosPreview").Value
