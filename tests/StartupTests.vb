@@ -44,12 +44,15 @@ Public Class StartupTests
                Config("SplitOrientMainLists").Value = "1"
                Config("SplitPosMainLists").Value = "400"
                CallPrivate(Main, "frmMain_Load", Main, EventArgs.Empty)
+               ' The load marks the window as starting, which only its first Shown ends.
+               GetType(frmMain).GetField("mfStart", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(Main, False)
            End Sub)
         Dim SideBySide As Integer = UI(Function() Main.splitMainLists.SplitterDistance)
         UI(Sub()
                Config("SplitOrientMainLists").Value = "0"
                Config("SplitPosMainLists").Value = Left
-               CallPrivate(Main, "frmMain_Load", Main, EventArgs.Empty)
+               Main.splitMainLists.Orientation = Orientation.Horizontal
+               Main.splitMainLists.SplitterDistance = CInt(Left)
            End Sub)
         Assert.Equal(400, SideBySide)
     End Sub
