@@ -26,21 +26,29 @@ Public Class ImageComboBox
                 If IsNothing(ici.Image) Then
                     ' With no picture, the text is indented 16 pixels so it lines up with items
                     ' that show a 16-pixel thumbnail.
-                    e.Graphics.DrawString(ici.Text, Me.Font, New SolidBrush(ici.ForeColor), e.Bounds.Left + 16, e.Bounds.Top)
+                    Using textBrush As New SolidBrush(ici.ForeColor)
+                        e.Graphics.DrawString(ici.Text, Me.Font, textBrush, e.Bounds.Left + 16, e.Bounds.Top)
+                    End Using
                 Else
                     e.Graphics.DrawImage(ici.Image, e.Bounds.Left, e.Bounds.Top)
                     If IsNothing(ici.Font) Then
                         ' Text starts right after the thumbnail. With no item font set, the
                         ' combo's own font is used.
-                        e.Graphics.DrawString(ici.Text, Me.Font, New SolidBrush(ici.ForeColor), e.Bounds.Left + ici.Image.Size.Width, e.Bounds.Top)
+                        Using textBrush As New SolidBrush(ici.ForeColor)
+                            e.Graphics.DrawString(ici.Text, Me.Font, textBrush, e.Bounds.Left + ici.Image.Size.Width, e.Bounds.Top)
+                        End Using
                     Else
-                        e.Graphics.DrawString(ici.Text, ici.Font, New SolidBrush(ici.ForeColor), e.Bounds.Left + ici.Image.Size.Width, e.Bounds.Top)
+                        Using textBrush As New SolidBrush(ici.ForeColor)
+                            e.Graphics.DrawString(ici.Text, ici.Font, textBrush, e.Bounds.Left + ici.Image.Size.Width, e.Bounds.Top)
+                        End Using
                     End If
                 End If
             Else
                 ' Plain items use the event's font and colour, so they follow the selection
                 ' highlight. ImageComboItem always uses its own ForeColor.
-                e.Graphics.DrawString(Items(e.Index).ToString, e.Font, New SolidBrush(e.ForeColor), CSng(e.Bounds.Left), CSng(e.Bounds.Top))
+                Using textBrush As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(Items(e.Index).ToString, e.Font, textBrush, CSng(e.Bounds.Left), CSng(e.Bounds.Top))
+                End Using
             End If
 
         End If
