@@ -54,7 +54,7 @@ Public Class PrivateSideButtonCollection
   End Sub
 
   Public Overrides Sub AddRange(ByVal c As System.Collections.ICollection)
-    MyBase.AddRange(c)
+    MyBase.InsertRange(Me.Count, c)
 
     ' AfterAddButton fires per button, but Changed fires only once for the whole range.
     For Each o As Object In c
@@ -70,7 +70,10 @@ Public Class PrivateSideButtonCollection
       Return MyBase.Item(index)
     End Get
     Set(ByVal value As Object)
+      Dim oldValue As Object = MyBase.Item(index)
       MyBase.Item(index) = value
+      RemoveButtonHandler(CType(oldValue, SideButton))
+      AddButtonHandler(CType(value, SideButton))
     End Set
   End Property
 
@@ -119,21 +122,35 @@ Public Class PrivateSideButtonCollection
   End Sub
 
   Public Overrides Sub SetRange(ByVal index As Integer, ByVal c As System.Collections.ICollection)
+    Dim oldItems As New ArrayList(MyBase.GetRange(index, c.Count))
     MyBase.SetRange(index, c)
+    For Each o As Object In oldItems
+      RemoveButtonHandler(CType(o, SideButton))
+    Next
+    For Each o As Object In c
+      AddButtonHandler(CType(o, SideButton))
+    Next
     RaiseEvent Changed(Me, New System.EventArgs)
   End Sub
 
   Public Overrides Sub InsertRange(ByVal index As Integer, ByVal c As System.Collections.ICollection)
     MyBase.InsertRange(index, c)
+    For Each o As Object In c
+      AddButtonHandler(CType(o, SideButton))
+    Next
     RaiseEvent Changed(Me, New System.EventArgs)
   End Sub
 
   Public Overrides Sub Insert(ByVal index As Integer, ByVal value As Object)
     MyBase.Insert(index, value)
+    AddButtonHandler(CType(value, SideButton))
     RaiseEvent Changed(Me, New System.EventArgs)
   End Sub
 
   Public Overrides Sub Clear()
+    For number As Integer = 0 To Me.Count - 1
+      RemoveButtonHandler(CType(Me.Item(number), SideButton))
+    Next
     MyBase.Clear()
     RaiseEvent Changed(Me, New System.EventArgs)
   End Sub
