@@ -904,6 +904,7 @@ Public Class SQLDataGrid : Inherits DataGridView
                         If CheckState(CInt(tTables(mTempTable)), TableStates.CHANGED) OrElse CheckState(CInt(tTables(mTempTable)), TableStates.LIMITEDLOADED) AndAlso tNewState = TableStates.FULLLOADED Then
                             tCommand = New SQLiteCommand("Drop Table " & mTempTable, mConnection)
                             tCommand.ExecuteNonQuery()
+                            tCommand.Dispose()
                             tTables.Remove(mTempTable)
                         End If
                     End If
@@ -915,6 +916,7 @@ Public Class SQLDataGrid : Inherits DataGridView
                         If tTables.ContainsKey(mTempTable) AndAlso CheckState(CInt(tTables(mTempTable)), TableStates.CHANGED) Then
                             tCommand = New SQLiteCommand("Drop Table " & mTempTable, mConnection)
                             tCommand.ExecuteNonQuery()
+                            tCommand.Dispose()
                             tTables.Remove(mTempTable)
                         End If
                     End If
@@ -953,7 +955,7 @@ Public Class SQLDataGrid : Inherits DataGridView
                                 ' primary key, and the WHERE is not applied again. A missing
                                 ' FULLOADED entry reads as Nothing and converts to 0; a stored
                                 ' count of 1000000 or more disables this path.
-                                If CInt(tTables(tTables.GetKey(i))) = 8 Then
+                                If tTables.GetKey(i).ToString <> FULLOADED AndAlso CInt(tTables(tTables.GetKey(i))) = 8 Then
                                     If CInt(tTables(FULLOADED)) >= 1000000 Then
                                         Exit For
                                     End If
@@ -978,8 +980,10 @@ Public Class SQLDataGrid : Inherits DataGridView
                         tCommand = New SQLiteCommand(tCreate & " order by " & SortColumn & tArgs.SortColumnCase & " " & tOrder & mLimitSql, mConnection)
                         tCommand.ExecuteNonQuery()
                         If fReverse Then
+                            tCommand.Dispose()
                             tCommand = New SQLiteCommand("Create Temp Table " & mTempTable & " as Select * from " & mTempTable & tSuffix & " order by rowid desc", mConnection)
                             tCommand.ExecuteNonQuery()
+                            tCommand.Dispose()
                             tCommand = New SQLiteCommand("Drop Table " & mTempTable & tSuffix, mConnection)
                             tCommand.ExecuteNonQuery()
                         End If
@@ -1018,7 +1022,9 @@ Public Class SQLDataGrid : Inherits DataGridView
                         Else
                             tCountSql = "SELECT COUNT(*) From " & mTempTable
                         End If
-                        tCount = CInt(New SQLiteCommand(tCountSql, mConnection).ExecuteScalar())
+                        Using tCountCommand As New SQLiteCommand(tCountSql, mConnection)
+                            tCount = CInt(tCountCommand.ExecuteScalar())
+                        End Using
                     End If
                 End If
                 ' The Cache, including its first page query, is built on the worker.
@@ -1027,6 +1033,9 @@ Public Class SQLDataGrid : Inherits DataGridView
             Catch ex As Exception
                 MessageBox.Show("Error-LoadDatas: " & ex.Message, Name, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 tCount = 0
+                Cursor = Cursors.Default
+                SetControls(True)
+                IsLoading = False
             End Try
             If Not IsNothing(tCommand) Then tCommand.Dispose()
             DataCount = tCount
@@ -1316,6 +1325,7 @@ Public Class SQLDataGrid : Inherits DataGridView
             ' index mirroring.
             oDummy = SortColumn & " asc"
         End If
+        If Not IsNothing(mCacheCommand) Then mCacheCommand.Dispose()
         Dim tRetriever As New DataRetriever(mConnection, mCacheCommand, tSQL, oDummy, mTempTable)
         ListCache = New Cache(tRetriever, ROWSCACHECOUNT)
     End Sub
@@ -1326,7 +1336,10 @@ Public Class SQLDataGrid : Inherits DataGridView
         Invalidate()
         IsLoading = False
         PerfTimer.Stop()
-        RaiseEvent LoadingTime(Me, PerfTimer.Elapsed.TotalSeconds, 0)
+        If e.Error IsNot Nothing Then
+            MessageBox.Show("Error-LoadDatas: " & e.Error.Message, Name, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End If
+        RaiseEvent LoadingTime(Me, PerfTimer.Elapsed.TotalSeconds, DataCount)
     End Sub
 
 #End Region
@@ -1391,7 +1404,7 @@ Public Class SQLDataGrid : Inherits DataGridView
                 ' The value is pulled back so the last page stays full.
                 VScroll.LargeChange = iMax
                 If iMax + VScroll.Value > VScroll.Maximum + 1 Then
-                    VScroll.Value = VScroll.Maximum - iMax
+                    VScroll.Value = VScroll.Maximum - iMax + 1
                 End If
                 Dim tWasLoading As Boolean = IsLoading
                 ' IsLoading suppresses CellValueNeeded and SelectionChanged while RowCount

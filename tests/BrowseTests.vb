@@ -261,6 +261,11 @@ Public Class BrowseTests
             End Sub)
         Assert.Equal("1 Block", UI(Function() C64List.Item("iSize", 0).Value))
         Run(Sub() C64List.SortColumn = "tProgram")
+        ' All eight programs found by their path, then sorted anew: the count kept for the search
+        ' is no table to sort from.
+        Search(Main.cboPath, Folder)
+        Assert.EndsWith(" | 6/8", Run(Sub() C64List.SortColumn = "iSize"))
+        Run(Sub() C64List.SortColumn = "tProgram")
         Assert.Empty(Messages)
     End Sub
 
