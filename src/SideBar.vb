@@ -86,6 +86,7 @@ Imports System.Drawing.Text
         'Paint Background
         Dim Brush As New SolidBrush(BackColor)
         e.Graphics.FillRectangle(Brush, BackRect)
+        Brush.Dispose()
         'Paint only visible rectangles
         For Each Group As SideGroup In mSideGroups
             If Group.Visible Then
@@ -127,12 +128,12 @@ Imports System.Drawing.Text
         If miOldWidth > ClientSize.Width Then miOldWidth = ClientSize.Width
         ' Same idea sideways, with a 30 px margin to the left of the smaller width. Example: 100
         ' to 160 gives x = 70, width 90.
-        r.Union(New Region(New RectangleF(miOldWidth - 30, 0, XWidth + 30, ClientSize.Height)))
+        r.Union(New RectangleF(miOldWidth - 30, 0, XWidth + 30, ClientSize.Height))
         miOldWidth = ClientSize.Width
         'Add rectangle of up & down button
         For Each GroupButton As SideGroup In mSideGroups
-            If GroupButton.ButtonUp.Visible Then r.Union(New Region(GroupButton.ButtonUp.Bounds))
-            If GroupButton.ButtonDown.Visible Then r.Union(New Region(GroupButton.ButtonDown.Bounds))
+            If GroupButton.ButtonUp.Visible Then r.Union(GroupButton.ButtonUp.Bounds)
+            If GroupButton.ButtonDown.Visible Then r.Union(GroupButton.ButtonDown.Bounds)
         Next
         'Fill Bounds array
         For i As Integer = 0 To mSideGroups.Count - 1
@@ -146,8 +147,8 @@ Imports System.Drawing.Text
             Dim Group As SideGroup
             Group = mSideGroups(i)
             'Add rectangle of up & down button
-            If Group.ButtonUp.Visible Then r.Union(New Region(Group.ButtonUp.Bounds))
-            If Group.ButtonDown.Visible Then r.Union(New Region(Group.ButtonDown.Bounds))
+            If Group.ButtonUp.Visible Then r.Union(Group.ButtonUp.Bounds)
+            If Group.ButtonDown.Visible Then r.Union(Group.ButtonDown.Bounds)
             'If a group bounds differs?
             Dim NewBounds As Rectangle = Group.Bounds
             ' Only the first group whose bottom moved matters: everything from its top down to the
@@ -163,6 +164,7 @@ Imports System.Drawing.Text
             End If
         Next
         Invalidate(r)
+        r.Dispose()
     End Sub
     Private Sub UpdateButton(ByVal Button As SideButton)
         If mfDisposed OrElse mfInUpdate OrElse Button Is Nothing Then Exit Sub
@@ -203,7 +205,7 @@ Imports System.Drawing.Text
     Private Sub mSideGroups_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles mSideGroups.VisibleChanged
         If mfDisposed Then Exit Sub
         Call SetupHeaders()
-        Invalidate(New Region(ClientRectangle))
+        Invalidate(ClientRectangle)
     End Sub
     'Reacts on [Updating] Changed
     Private Sub mSideGroups_Changed(ByVal sender As Object, ByVal e As EventArgs) Handles mSideGroups.Changed
@@ -212,7 +214,7 @@ Imports System.Drawing.Text
             UpdateButton(DirectCast(sender, SideButton))
         Else
             Call SetupHeaders()
-            Invalidate(New Region(ClientRectangle))
+            Invalidate(ClientRectangle)
         End If
     End Sub
     'Reacts on its own VisibleChanged
@@ -358,7 +360,7 @@ Imports System.Drawing.Text
             UpdateRect.X = 0
             UpdateRect.Width = ClientSize.Width
             UpdateRect.Height = ClientSize.Height - UpdateRect.Y
-            Invalidate(New Region(UpdateRect))
+            Invalidate(UpdateRect)
             'Redraw
             mSliding.Start()
         Else
@@ -381,7 +383,7 @@ Imports System.Drawing.Text
             DirectCast(mSelectedButton, SideScrollButton).Click()
             SetupHeaders()
             Dim Group As SideGroup = DirectCast(mSelectedButton, SideScrollButton).Group
-            Invalidate(New Region(Group.Bounds))
+            Invalidate(Group.Bounds)
         End If
     End Sub
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -427,7 +429,7 @@ Imports System.Drawing.Text
                     OutVal -= (DefValue.DefaultGroupHeight + 1) * (Rows - 1)
                     If NewHeight > OutVal Then NewHeight = OutVal
                     If NewHeight < DefValue.DefaultGroupHeight + 1 Then NewHeight = DefValue.DefaultGroupHeight + 1
-                    Group.CanShowButtons = Group(True) And NewHeight <> DefValue.DefaultGroupHeight
+                    Group.CanShowButtons = Group(True) And NewHeight > DefValue.DefaultGroupHeight + 1
                     ' Bounds stay inside the 1 px border on both sides; height NewHeight - 1 plus
                     ' Top += NewHeight - 1 makes groups touch with no gap or overlap.
                     Group.Bounds = New Rectangle(ClientRectangle.X + 1, Top, ClientSize.Width - 2, NewHeight - 1)
