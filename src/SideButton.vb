@@ -282,10 +282,13 @@ Public Property Visible() As Boolean
               c2 = c1
               c1 = h
           End If
-          Dim b As LinearGradientBrush = New LinearGradientBrush(rect, c1, c2, LinearGradientMode.Vertical)
-          ' The fill is inset by 1 pixel so it stays inside the grey outline drawn next.
-          e.Graphics.FillRectangle(b, rect.Left + 1, rect.Top + 1, rect.Width - 2, rect.Height - 2)
-          e.Graphics.DrawRectangle(New Pen(Color.FromArgb(255, 144, 144, 144)), rect.Left, rect.Top, rect.Width - 1, rect.Height - 1)
+          Using b As LinearGradientBrush = New LinearGradientBrush(rect, c1, c2, LinearGradientMode.Vertical)
+              ' The fill is inset by 1 pixel so it stays inside the grey outline drawn next.
+              e.Graphics.FillRectangle(b, rect.Left + 1, rect.Top + 1, rect.Width - 2, rect.Height - 2)
+          End Using
+          Using p As New Pen(Color.FromArgb(255, 144, 144, 144))
+              e.Graphics.DrawRectangle(p, rect.Left, rect.Top, rect.Width - 1, rect.Height - 1)
+          End Using
       End If
 
 
@@ -297,7 +300,7 @@ Public Property Visible() As Boolean
           ' image in a 200x26 area gives sc = 48/26 ≈ 1.846, which draws it about 26x26.
           Dim sc As Double = Math.Max(1, Math.Max(Image.Width / rect.Width, Image.Height / rect.Height))
 
-          Dim rd As New Rectangle(rect.Left + 10, rect.Top + (rect.Height - Image.Height) \ 2, CInt(Image.Width / sc), CInt(Image.Height / sc))
+          Dim rd As New Rectangle(rect.Left + 10, rect.Top + (rect.Height - CInt(Image.Height / sc)) \ 2, CInt(Image.Width / sc), CInt(Image.Height / sc))
 
           If Not Enabled Then
               ' DrawImageDisabled has no size argument, so the scale is applied through the
@@ -308,14 +311,17 @@ Public Property Visible() As Boolean
               ControlPaint.DrawImageDisabled(e.Graphics, Image, 0, 0, SystemColors.ControlLightLight)
               e.Graphics.ResetTransform()
           Else
-              Dim rs As New RectangleF(0, 0, rd.Width, rd.Height)
+              Dim rs As New RectangleF(0, 0, Image.Width, Image.Height)
               Dim rd2 = New RectangleF(rd.Left, rd.Top, rd.Width, rd.Height)
               e.Graphics.DrawImage(Image, rd2, rs, GraphicsUnit.Pixel)
               '<----- hinzugefügt, um ein HAKEN an Einzoomen beim zufügen rechts bei Bildern anzeigen zu können ----->
               If mfChecked Then
                   ' dont scale this:
                   rd2 = New RectangleF(rd.Left + 10, rd.Top + 8, rd.Width, rd.Height)
-                  e.Graphics.DrawImage(My.Resources.add, rd2, rs, GraphicsUnit.Pixel)
+                  rs = New RectangleF(0, 0, rd.Width, rd.Height)
+                  Using addImg As Image = My.Resources.add
+                      e.Graphics.DrawImage(addImg, rd2, rs, GraphicsUnit.Pixel)
+                  End Using
               End If
           End If
       End If
