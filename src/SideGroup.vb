@@ -131,6 +131,7 @@ Public Class SideGroup
             ' Uses the count from the previous layout, before it is reset below, to pull
             ' StartButton back so the last page stays filled when the group grows.
             If miVisibleButtons - (StartButton) < VisibleSize Then StartButton = (miVisibleButtons - VisibleSize)
+            If StartButton < 0 Then StartButton = 0
             miVisibleButtons = 0
             ' Scrolled buttons start StartButton rows above the content area; those rows are
             ' placed above the header and are skipped by SelectButton and Paint.
@@ -341,7 +342,9 @@ Public Class SideGroup
             End If
         End If
         If Not String.IsNullOrEmpty(Text) Then
-            System.Windows.Forms.TextRenderer.DrawText(e.Graphics, Text, New Font(font, FontStyle.Bold), r2, Color.Black, TextFormatFlags.VerticalCenter)
+            Using BoldFont As New Font(font, FontStyle.Bold)
+                System.Windows.Forms.TextRenderer.DrawText(e.Graphics, Text, BoldFont, r2, Color.Black, TextFormatFlags.VerticalCenter)
+            End Using
         End If
         Static PenLight As New Pen(Color.FromArgb(255, 206, 206, 206))
         Static PenDark As New Pen(Color.FromArgb(255, 255, 255, 255))
