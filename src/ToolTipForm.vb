@@ -7,6 +7,7 @@ Public Class ToolTipForm
 
     Dim value As Double = 0
     Private iHold As Integer
+    Private Fade As Boolean = True
 
     Private WithEvents t As New Timer
     Private l As New Label
@@ -21,6 +22,7 @@ Public Class ToolTipForm
         Location = New Point(0, Me.ParentForm.Height - Size.Height - 3)
         BringToFront()
         value = 0
+        Fade = True
         ' At a 10 ms interval, 200 ticks hold full opacity for about two seconds. Fade-in takes
         ' about 34 ticks (0.03 per tick, from 0 to above 1).
         iHold = 200
@@ -31,9 +33,9 @@ Public Class ToolTipForm
     Private Sub ToolTipForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         t.Stop()
         Me.Opacity = 0
-        ' Closing is cancelled and the form is only made transparent, so the same instance can be
+        ' A close by the user is cancelled and the form is only made transparent, so the same instance can be
         ' shown again by ShowTip.
-        e.Cancel = True
+        e.Cancel = (e.CloseReason = CloseReason.UserClosing)
     End Sub
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -54,9 +56,8 @@ Public Class ToolTipForm
     End Sub
 
     Private Sub t_Tick(sender As Object, e As EventArgs) Handles t.Tick
-        ' Static keeps the fade phase across ticks. It turns back to True only once the fade-out
-        ' ends.
-        Static Fade As Boolean = True
+        ' Fade keeps the fade phase across ticks. It turns back to True when ShowTip starts a tip
+        ' or once the fade-out ends.
 
         Me.Opacity = value
         If Fade Then
