@@ -79,6 +79,12 @@ Public Class frmC64File
       ' keeps NULL from being overwritten by the default key.
       FieldChanged(2) = ((IsDBNull(StartProg) AndAlso NewProfil <> DefaultProfil) OrElse (Not IsDBNull(StartProg) AndAlso NewProfil <> StartProg.ToString))
 
+      ' Stored parameters belong to the previous start program, so they are cleared when it changes.
+      If FieldChanged(2) AndAlso Not FieldChanged(1) AndAlso StartParams <> "" Then
+        NewParams = ""
+        FieldChanged(1) = True
+      End If
+
       ' At least one field is set here, so the SET list is never empty. Commas are added only
       ' between fields that are present.
       If FieldChanged(0) OrElse FieldChanged(1) OrElse FieldChanged(2) Then
