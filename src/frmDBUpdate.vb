@@ -144,6 +144,7 @@ Public Class frmDBUpdate
         End If
 
         mfCancel = False
+        miRowCounter = 0
         mUpdateStarted = True
         cmdOK.Enabled = False
         cmdPath.Enabled = False
@@ -266,7 +267,7 @@ Public Class frmDBUpdate
                 iCount = 0
                 sTrans = cn.BeginTransaction
 
-                cmd2.CommandText = "INSERT INTO MainFiles (ID,tFileName,tType,tPath,tUnpackPath,tImage,iFileType,iArchivType,tsCreated,tsChanged,tsLastStarted) VALUES (@ID,@tFileName,@tType,@tPath,@tUnpackPath,@tImage,@iFileType,@iArchivType,@tsCreated,@tsChanged,@tsLastStarted)"
+                cmd2.CommandText = "INSERT INTO MainFiles (ID,tFileName,tType,tPath,tUnpackPath,tImage,iFileType,iArchivType,tsCreated,tsChanged,tsLastStarted,iGB) VALUES (@ID,@tFileName,@tType,@tPath,@tUnpackPath,@tImage,@iFileType,@iArchivType,@tsCreated,@tsChanged,@tsLastStarted,@iGB)"
                 cmd2.Transaction = sTrans
 
                 For Each drv In dt.Rows
@@ -435,6 +436,8 @@ Public Class frmDBUpdate
                 End If
 
             Catch ex As Exception
+                If oArais IsNot Nothing Then oArais.Close()
+                If cn IsNot Nothing Then cn.Close()
                 MessageBox.Show("Error: " & ex.Message, "UpdateDB", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         ElseIf mSourceVersion < "4.3.0" Then
