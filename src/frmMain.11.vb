@@ -178,8 +178,9 @@ Partial Friend Class frmMain
         Dim strSQL As String
         Dim mbDone As Boolean = False
         Dim tExt As String
-        Dim DBConnect As OleDbConnection
-        Dim SQLDBConnect As SQLiteConnection
+        Dim DBConnect As OleDbConnection = Nothing
+        Dim SQLDBConnect As SQLiteConnection = Nothing
+        Dim Command As SQLiteCommand = Nothing
         Dim DBVersion As String
         Dim Dlg As frmDBUpdate
         Dim ex As Exception
@@ -222,6 +223,7 @@ Partial Friend Class frmMain
             Catch ex
                 Hat_fehler = True
                 strError = ex.Message
+                If DBConnect IsNot Nothing Then DBConnect.Close()
             End Try
 
 
@@ -253,7 +255,7 @@ Partial Friend Class frmMain
                 If Not Hat_fehler Then
                     ' DB-Version extra checken
 
-                    Dim Command = SQLDBConnect.CreateCommand
+                    Command = SQLDBConnect.CreateCommand
                     SQLDBVersion = DBDataset.Tables(0).Rows(0).Item(0).ToString
                     ' Versions are compared as text, so every step whose bound sorts above the
                     ' stored version runs; a 4.0 database gets the columns, then both indexes,
@@ -300,6 +302,8 @@ Partial Friend Class frmMain
             Catch ex
                 Hat_fehler = True
                 strError = ex.Message
+                If Command IsNot Nothing Then Command.Dispose()
+                If SQLDBConnect IsNot Nothing Then SQLDBConnect.Close()
             End Try
 
             ' Reached on success and on failure, because the Try catches every exception.
