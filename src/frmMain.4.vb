@@ -109,8 +109,14 @@ Partial Class frmMain
                         If Filter.Items(Keys(iFilter)).Field.ToUpper = "IFILETYPE" AndAlso ".ZIP;.7Z;.RAR;.GZ;.LHA;.ISO".Contains(Filter.Items(Keys(iFilter)).Value) Then
                             tFieldname = "iArchivType"
                         End If
+                        Dim tCompValue As String
+                        If Filter.Items(Keys(iFilter)).Field.ToUpper = "ISIZE" Then
+                            tCompValue = CLng(Val(Filter.Items(Keys(iFilter)).Value)).ToString
+                        Else
+                            tCompValue = CInt(FileTypes.GetFileTypeByExtension(Filter.Items(Keys(iFilter)).Value)).ToString
+                        End If
                         AddWhere(mtLastWhere, tFieldname & " " &
-                                 Filter.Items(Keys(iFilter)).Compare & CInt(FileTypes.GetFileTypeByExtension(Filter.Items(Keys(iFilter)).Value)).ToString,
+                                 Filter.Items(Keys(iFilter)).Compare & tCompValue,
                                  Filter.Items(Keys(iFilter)).Join & BracketjustOpend)
                     Case "TIMAGE", "TFILENAME", "TPATH", "TUNPACKPATH", "TPROGRAM", "TEXTENSION"
                         Select Case Filter.Items(Keys(iFilter)).Compare
@@ -330,6 +336,7 @@ Partial Class frmMain
             FirstTrackSector As Integer, SectorTT As Integer, SectorTS As Integer, iCounter As Integer, iOffset As Integer, iLastStart As Integer
         Dim iRecordPos As Integer = 0
         Dim bTrack(29) As Byte, bSector(29) As Byte, tValue As String
+        Dim DiskImage As FileStream = Nothing
 
         Try
             ' The copy is named by file ID, so an older copy for the same ID is deleted first;
@@ -339,7 +346,7 @@ Partial Class frmMain
             File.Copy(tFilePath, tTempFile)
 
             iRecord = 1
-            Dim DiskImage As FileStream = File.Open(tTempFile, FileMode.Open, FileAccess.ReadWrite)
+            DiskImage = File.Open(tTempFile, FileMode.Open, FileAccess.ReadWrite)
             ' Positions here are 1-based, hence the -1 on every Seek. iLastTrack holds the sector
             ' number of the first block and iCounter caps how many directory blocks are read.
             If iFileType = FileType.D81 Then
@@ -423,6 +430,7 @@ Partial Class frmMain
             DiskImage.Close()
             Return tTempFile
         Catch ex As Exception
+            If DiskImage IsNot Nothing Then DiskImage.Close()
             MessageBox.Show(TranslateText("TempFile-Error: ") & Err.Description, AppName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return ""
         End Try
