@@ -174,7 +174,7 @@ Partial Friend Class frmMain
     ' Creates a new, empty database
     Private Function MakeNewDB() As Boolean
         Dim NewDB As String
-        Dim Filter As String = "SQLite 3 (*.db)|*.db|" & TranslateText("Alle Dateien") & "|"
+        Dim Filter As String = "SQLite 3 (*.db)|*.db|" & TranslateText("Alle Dateien") & "|*.*"
         Dim StartDir As String
 
         Dim mfOpen As Boolean = False
@@ -284,6 +284,8 @@ Partial Friend Class frmMain
             ' ConnectionPath is cleared with it.
             If FileManager.DBConnectString = "" Then
                 ConnectionPath = ""
+                mfStart = mfStartOld
+                Cursor = Cursors.Default
                 Return False
             End If
 
@@ -388,6 +390,7 @@ Partial Friend Class frmMain
         ' prevent reload by selecting the row and call GetList()
         If Not lst.Rows(iRow).Selected Then
             mfNoRequery = True
+            lst.Rows(iRow).Selected = True
             mfNoRequery = False
         End If
         GetListItem(lst, iRow)
