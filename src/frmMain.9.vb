@@ -694,6 +694,7 @@ Ende:
 
         mfStartSidProcess = True
 
+        Try
         ' A running Sidplay3 is never closed here. Each call starts the player again with a
         ' command line.
         fCloseActSidPlayer = fCloseActSidPlayer AndAlso Not (ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3)
@@ -702,6 +703,7 @@ Ende:
         ' changed.
         If mfPlayerWindowModeChanged OrElse fCloseActSidPlayer Then
             CloseSidPlayerProcess()
+            If Not IsNothing(ActSidPlayer.StartProcess) Then ActSidPlayer.StartProcess.Dispose()
             ActSidPlayer.StartProcess = New Process()
             mfPlayerWindowModeChanged = False
         End If
@@ -757,7 +759,9 @@ Ende:
         End With
 
         TimerSidLabel.Start()
-        mfStartSidProcess = False
+        Finally
+            mfStartSidProcess = False
+        End Try
         Me.Select()
     End Sub
 
