@@ -191,6 +191,8 @@ Public Class frmParam
 
         Dim para() As String
 
+        If IsNothing(lstParam.SelectedItem) Then Exit Sub
+
         ' Only the part before " = " is appended, e.g. "<$input$> = ..." adds "<$input$>"; quoted
         ' entries keep their quotes.
         para = Split(lstParam.SelectedItem.ToString, " = ")
