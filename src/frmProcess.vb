@@ -49,6 +49,7 @@ Public Class frmProcess
   ''' and closing only close the form.
   ''' </summary>
   Private CancelPressed As Boolean
+  Private mCloseWhenDone As Boolean
   Private mfActivated As Boolean        'Dialog wurde bereits angezeigt
   Private mMsgCount As Integer
   ''' <summary>
@@ -165,7 +166,7 @@ Public Class frmProcess
     Else
       Dim AllDone As Boolean = True
       While AllDone
-        If mCancelSearch Then Exit Function
+        If mCancelSearch Then Exit While
 
         ' Attribute bit 16 is FILE_ATTRIBUTE_DIRECTORY. Names starting with a dot are skipped;
         ' this covers the . and .. entries and also any dot-named folder.
@@ -229,7 +230,7 @@ Public Class frmProcess
               FileFound = FileExists(tSearchFile)
             ElseIf sCurPath.StartsWith(tOldPath) Then
               If sCurPath = sNewPath Then
-                FileFound = True
+                FileFound = FileExists(tSearchFile)
               Else
                 FileFound = FileExists(tSearchFile)
               End If
@@ -958,8 +959,11 @@ Public Class frmProcess
              Actions.Action_ComparePRGs
 
           ' Closing the window acts like Cancel. The first attempt stops the work and keeps the
-          ' dialog open; once CancelPressed is set, the close goes through.
+          ' dialog open; once CancelPressed is set and the worker has ended, the close goes through.
           If CancelPressed = False Then
+            CancelProcess()
+            e.Cancel = True
+          ElseIf BGW.IsBusy Then
             CancelProcess()
             e.Cancel = True
           End If
@@ -1221,7 +1225,7 @@ Public Class frmProcess
       Dim AllDone As Boolean = True
       While AllDone
 
-        If mCancelSearch Then Exit Sub
+        If mCancelSearch Then Exit While
 
         Dim searchInfo As FileSearchInfo
 
@@ -1527,7 +1531,7 @@ Public Class frmProcess
     If RowCol.Count > dvResult.RowCount Then dvResult.RowCount = RowCol.Count
     btnError.Enabled = btnError.Visible
     If btnError.Enabled Then
-      btnError.Text = btnError.Text + " (" + CStr(ImportProcess.ErrorList.Keys.Count) + ")"
+      btnError.Text = Regex.Replace(btnError.Text, " \(\d+\)$", "") + " (" + CStr(ImportProcess.ErrorList.Keys.Count) + ")"
     End If
 
     Params.ProcessObj = Nothing
@@ -1578,8 +1582,14 @@ Public Class frmProcess
         End If
 
       Case Actions.Action_CompactDB
-        sAllMsg.Append(e.Result.ToString)
-        InsertRow(0, e.Result.ToString)
+        If e.Error IsNot Nothing Then
+          Params.Result = Params.Result Or ResultMods.Result_Error
+          sAllMsg.Append(e.Error.Message)
+          InsertRow(ICON_Error, e.Error.Message)
+        Else
+          sAllMsg.Append(e.Result.ToString)
+          InsertRow(0, e.Result.ToString)
+        End If
         ShowDBSize()
 
       Case Actions.Action_ComparePRGs
@@ -1691,6 +1701,7 @@ Public Class frmProcess
     End Select
 
     SetOKButton()
+    If mCloseWhenDone Then Me.Close()
 
   End Sub
 
@@ -1904,11 +1915,9 @@ Public Class frmProcess
           ImportProcess.CancelProcess()
           mCancelSearch = True
           BGW.CancelAsync()
-          Do While BGW.IsBusy
-            Thread.Sleep(1000)
-            BGW = Nothing
-          Loop
-          BGW.Dispose()
+          ' The form is closed from RunWorkerCompleted once the worker has ended.
+          mCloseWhenDone = True
+          Exit Sub
         End If
       Catch
       End Try
@@ -2040,7 +2049,7 @@ Public Class frmProcess
                 Dim fInfo As IO.FileInfo = My.Computer.FileSystem.GetFileInfo(tFile)
                 ' With SearchCaseSensitive set, the name part must also match exactly; existing on
                 ' disk is not enough.
-                If fInfo.Exists AndAlso fInfo.Name = GetFileName(tFile) Then FileFound = True
+                If fInfo.Exists AndAlso Array.Exists(fInfo.Directory.GetFiles(fInfo.Name), Function(f) String.Equals(f.Name, fInfo.Name, StringComparison.Ordinal)) Then FileFound = True
               Else
                 FileFound = File.Exists(tFile)
               End If

@@ -109,15 +109,18 @@ Public Class DatabaseTests
         Dim DBPath As String = CreateNewDB(Folder & "Lost.db", NewDBMode.NewDB_All, False)
         RunSQL(DBPath, "INSERT INTO MainFiles (ID,tFileName,tType,tPath,tUnpackPath,iFileType,iBlocksfree) VALUES " &
                "(1,'Hero.d64','d64','" & Folder & "old" & Sep & "Hero.d64',NULL,1,600),(2,'Here.prg','prg','" & Folder & "Here.prg',NULL,4,NULL)," &
-               "(3,'a.prg','prg','" & Folder & "Games.zip','a.prg',4,NULL),(4,'b.prg','prg','" & Folder & "Games.zip','b.prg',4,NULL)",
+               "(3,'a.prg','prg','" & Folder & "Games.zip','a.prg',4,NULL),(4,'b.prg','prg','" & Folder & "Games.zip','b.prg',4,NULL)," &
+               "(5,'Zap.d64','d64','" & Folder & "old" & Sep & "Zap.d64',NULL,1,NULL)",
                "INSERT INTO C64Files (ID,MainFiles_ID,tProgram,tExtension,iIndex,iSize) VALUES (1,1,'HERO','PRG',0,20),(2,3,'A','PRG',0,4)")
         UI(Function() CallPrivate(Main, "OpenDatabase", DBPath))
 
-        ' The user points frmSearchPath at the folder Hero.d64 moved to, then deletes the rest.
+        ' The user points frmSearchPath from the old folder to the folder Hero.d64 moved to, where
+        ' Zap.d64 is not, then deletes the rest.
         Dim SearchedPath As String = Nothing
         Answer("frmSearchPath", Function(f)
                                     With DirectCast(f, frmSearchPath)
                                         SearchedPath = .cboLostPath.Text
+                                        .cboLostPath.SelectedItem = .cboLostPath.Items.Cast(Of String).Single(Function(Item) Item.TrimEnd(Sep).EndsWith("old"))
                                         .lblNewPath.Text = Folder & "moved"
                                         .cmdOK.Enabled = True
                                         .cmdOK.PerformClick()
