@@ -75,6 +75,7 @@ Public Class frmWelcome
 
     Private Sub frmWelcome_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         Dim EMU As Emutype = Array.IndexOf(EmuNames, cboEmus.SelectedItem)
+        If EMU < 0 Then EMU = Emutype.VICE
 
         ' VICE is always registered: here when another emulator is the default, otherwise as the
         ' default below.
