@@ -2932,7 +2932,7 @@ CheckLoadZipFile:
         If hFile.IsInvalid = False Then
             bOk = True
             While bOk
-                If mCancel Then Exit Sub
+                If mCancel Then Exit While
                 ' 16 is the directory attribute. Entries starting with "." and folders recorded as
                 ' nested-archive folders are not entered.
                 If (ffd.dwFileAttributes And 16) <> 0 Then
