@@ -2,7 +2,7 @@ Imports System.Data.SQLite
 Imports System.IO.Compression
 
 ''' <summary>
-''' Issue 4 (job C3): archives imported as Datei > Datei importieren does it (frmProcess hands the
+''' Job C3: archives imported as Datei > Datei importieren does it (frmProcess hands the
 ''' file to clsImport.ImportOneFile on its worker thread, then closes the transaction).
 ''' </summary>
 Public Class ArchiveTests

@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ''' <summary>
-''' Issue 6: browsing a database with imported files: the where-clauses that the search fields,
+''' Browsing a database with imported files: the where-clauses that the search fields,
 ''' the file-type combo, the favourites box, the new-files view and the filters build, what the
 ''' lists then hold, the views and columns, and the preview.
 ''' </summary>

@@ -3,7 +3,7 @@ Imports System.IO.Compression
 Imports System.Reflection
 
 ''' <summary>
-''' Issue 7: the per-file commands of the Bearbeiten menu (properties, Basic/Hex view, delete, copy,
+''' The per-file commands of the Bearbeiten menu (properties, Basic/Hex view, delete, copy,
 ''' move, extract, compare, open path, clipboard), each started through frmMain.DoCommand as the menu
 ''' does, on a new database of its own with files made here; plus the rules of the viewer.
 ''' </summary>

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Text
 
 ''' <summary>
-''' Issue 5: files and folders imported, converter formats, refresh and program search, each run
+''' Files and folders imported, converter formats, refresh and program search, each run
 ''' through frmProcess as the main window starts it; plus the rules of the format readers. Every
 ''' test works on a new database of its own and on images made here.
 ''' </summary>

@@ -110,7 +110,7 @@ Public Class StartExitTests
 End Class
 
 ''' <summary>
-''' Issue 3: frmOptions raises each change with the contract of frmMain.OptionsForm_OptionsChanged,
+''' frmOptions raises each change with the contract of frmMain.OptionsForm_OptionsChanged,
 ''' deleting an emulator clears the file types' start programs, a language file is read and applied.
 ''' </summary>
 Public Class OptionsTests

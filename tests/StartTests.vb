@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Data.SQLite
 
 ''' <summary>
-''' Issue 8: starting files in an emulator with a profile's parameters, the SID player's toolbar and
+''' Starting files in an emulator with a profile's parameters, the SID player's toolbar and
 ''' files handed to the desktop's opener or Notepad. Each test opens its own archive of a D64 with three
 ''' programs, a SID with three tunes, a text file and a picture; the stand-ins log what they got.
 ''' </summary>

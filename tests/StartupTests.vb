@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 2: the program starts with its window laid out, and makes and opens a new database.
+''' The program starts with its window laid out, and makes and opens a new database.
 ''' </summary>
 Public Class StartupTests
 
