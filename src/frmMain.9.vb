@@ -695,70 +695,70 @@ Ende:
         mfStartSidProcess = True
 
         Try
-        ' A running Sidplay3 is never closed here. Each call starts the player again with a
-        ' command line.
-        fCloseActSidPlayer = fCloseActSidPlayer AndAlso Not (ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3)
+            ' A running Sidplay3 is never closed here. Each call starts the player again with a
+            ' command line.
+            fCloseActSidPlayer = fCloseActSidPlayer AndAlso Not (ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3)
 
-        ' The Process object is replaced only after the old player was closed or the window mode
-        ' changed.
-        If mfPlayerWindowModeChanged OrElse fCloseActSidPlayer Then
-            CloseSidPlayerProcess()
-            If Not IsNothing(ActSidPlayer.StartProcess) Then ActSidPlayer.StartProcess.Dispose()
-            ActSidPlayer.StartProcess = New Process()
-            mfPlayerWindowModeChanged = False
-        End If
-
-        'start sidplayer
-        With ActSidPlayer.StartProcess
-            .StartInfo.WorkingDirectory = ExtractDir(tPath).Replace("\", IO.Path.DirectorySeparatorChar)
-            .StartInfo.FileName = tPath
-
-            If ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3 Then
-                If fHide Then
-                    tParams = " -hide " & tParams
-                End If
-
-                .StartInfo.Arguments = "-console " & tParams
-            Else
-                .StartInfo.Arguments = tParams
+            ' The Process object is replaced only after the old player was closed or the window mode
+            ' changed.
+            If mfPlayerWindowModeChanged OrElse fCloseActSidPlayer Then
+                CloseSidPlayerProcess()
+                If Not IsNothing(ActSidPlayer.StartProcess) Then ActSidPlayer.StartProcess.Dispose()
+                ActSidPlayer.StartProcess = New Process()
+                mfPlayerWindowModeChanged = False
             End If
 
-            If fHide Then
-                .StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                .StartInfo.CreateNoWindow = True
+            'start sidplayer
+            With ActSidPlayer.StartProcess
+                .StartInfo.WorkingDirectory = ExtractDir(tPath).Replace("\", IO.Path.DirectorySeparatorChar)
+                .StartInfo.FileName = tPath
 
                 If ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3 Then
+                    If fHide Then
+                        tParams = " -hide " & tParams
+                    End If
+
+                    .StartInfo.Arguments = "-console " & tParams
+                Else
+                    .StartInfo.Arguments = tParams
+                End If
+
+                If fHide Then
+                    .StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    .StartInfo.CreateNoWindow = True
+
+                    If ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3 Then
+                        .StartInfo.UseShellExecute = False
+                    End If
+                Else
                     .StartInfo.UseShellExecute = False
                 End If
-            Else
-                .StartInfo.UseShellExecute = False
-            End If
 
-            ' EnableRaisingEvents stays True on a reused Process object, so the output handlers
-            ' are attached only once per object.
-            Dim fEvent As Boolean = ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3 AndAlso Not ActSidPlayer.StartProcess.EnableRaisingEvents
+                ' EnableRaisingEvents stays True on a reused Process object, so the output handlers
+                ' are attached only once per object.
+                Dim fEvent As Boolean = ActSidPlayer.SidPlayerTyp = Sidplayer.Tools_Sidplay3 AndAlso Not ActSidPlayer.StartProcess.EnableRaisingEvents
 
-            If fEvent Then
-                ' Redirection requires UseShellExecute = False, which both branches above set for
-                ' Sidplay3.
-                .StartInfo.RedirectStandardError = True
-                .StartInfo.RedirectStandardOutput = True
-                .EnableRaisingEvents = True
-                AddHandler .ErrorDataReceived, AddressOf GetSidplayerErrorOutput
-                AddHandler .OutputDataReceived, AddressOf GetSidplayerOutput
-            End If
+                If fEvent Then
+                    ' Redirection requires UseShellExecute = False, which both branches above set for
+                    ' Sidplay3.
+                    .StartInfo.RedirectStandardError = True
+                    .StartInfo.RedirectStandardOutput = True
+                    .EnableRaisingEvents = True
+                    AddHandler .ErrorDataReceived, AddressOf GetSidplayerErrorOutput
+                    AddHandler .OutputDataReceived, AddressOf GetSidplayerOutput
+                End If
 
-            .Start()
+                .Start()
 
-            If fEvent Then
-                ' Asynchronous reading can begin only after Start.
-                .BeginErrorReadLine()
-                .BeginOutputReadLine()
-            End If
+                If fEvent Then
+                    ' Asynchronous reading can begin only after Start.
+                    .BeginErrorReadLine()
+                    .BeginOutputReadLine()
+                End If
 
-        End With
+            End With
 
-        TimerSidLabel.Start()
+            TimerSidLabel.Start()
         Finally
             mfStartSidProcess = False
         End Try
