@@ -193,7 +193,6 @@ Public Class frmProcess
   Private Function CheckLostFiles(ByVal tSearchPath As String, ByVal tOldPath As String) As Integer
 
     Dim sCurPath As String
-    Dim sNewPath As String = ""
     Dim FileFound As Boolean
     Dim IsProceed As Boolean
     Dim SearchCount As Integer
@@ -226,20 +225,11 @@ Public Class frmProcess
             FileFound = False
             sCurPath = ExtractDir(DRow("tPath").ToString)
             tSearchFile = tSearchPath + GetFileName(DRow("tPath").ToString)
-            If tOldPath = "" Then
+            If tOldPath = "" OrElse sCurPath.StartsWith(tOldPath) Then
               FileFound = FileExists(tSearchFile)
-            ElseIf sCurPath.StartsWith(tOldPath) Then
-              If sCurPath = sNewPath Then
-                FileFound = FileExists(tSearchFile)
-              Else
-                FileFound = FileExists(tSearchFile)
-              End If
-            Else
-              sNewPath = ""
             End If
 
             If FileFound Then
-              sNewPath = sCurPath
               ' A new transaction begins when none exists yet or when the last one was committed,
               ' which leaves it without a Connection.
               If IsNothing(SQTrans) OrElse IsNothing(SQTrans.Connection) Then
