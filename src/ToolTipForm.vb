@@ -33,8 +33,8 @@ Public Class ToolTipForm
     Private Sub ToolTipForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         t.Stop()
         Me.Opacity = 0
-        ' A close by the user is cancelled and the form is only made transparent, so the same instance can be
-        ' shown again by ShowTip.
+        ' A close by the user is cancelled and the form is only made transparent, so the same
+        ' instance can be shown again by ShowTip.
         e.Cancel = (e.CloseReason = CloseReason.UserClosing)
     End Sub
 

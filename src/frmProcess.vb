@@ -949,7 +949,8 @@ Public Class frmProcess
              Actions.Action_ComparePRGs
 
           ' Closing the window acts like Cancel. The first attempt stops the work and keeps the
-          ' dialog open; once CancelPressed is set and the worker has ended, the close goes through.
+          ' dialog open; once CancelPressed is set and the worker has ended, the close goes
+          ' through.
           If CancelPressed = False Then
             CancelProcess()
             e.Cancel = True
