@@ -2935,7 +2935,7 @@ CheckLoadZipFile:
                 If mCancel Then Exit While
                 ' 16 is the directory attribute. Entries starting with "." and folders recorded as
                 ' nested-archive folders are not entered.
-                If (ffd.dwFileAttributes And 16) <> 0 Then
+                If (ffd.dwFileAttributes And FileAttributes.Directory) <> 0 Then
                     If Not (ffd.cFileName.StartsWith(".") OrElse FolderAndOrgFiles.ContainsKey((tTempPath & "\" & ffd.cFileName).ToUpper)) Then
                         If tUnpackedPath = "" Then
                             NewUnpackPath = ffd.cFileName

@@ -170,7 +170,7 @@ Public Class frmProcess
 
         ' Attribute bit 16 is FILE_ATTRIBUTE_DIRECTORY. Names starting with a dot are skipped;
         ' this covers the . and .. entries and also any dot-named folder.
-        If CBool(W32FindData.dwFileAttributes And 16) Then
+        If CBool(W32FindData.dwFileAttributes And FileAttributes.Directory) Then
           '-- folder
           If W32FindData.cFileName.StartsWith(".") = False Then
             SearchLostFiles = SearchLostFiles + SearchLostFiles(sNewPath & W32FindData.cFileName & "\", tOldPath)
@@ -700,7 +700,7 @@ Public Class frmProcess
 
         ' The same directory test and dot rule apply as in SearchLostFiles. Only files are
         ' counted.
-        If CBool(W32FindData.dwFileAttributes And 16) Then
+        If CBool(W32FindData.dwFileAttributes And FileAttributes.Directory) Then
           '-- folder
           If W32FindData.cFileName.StartsWith(".") = False Then
             CountImportFolder(ImportPath & W32FindData.cFileName & "\")
@@ -1220,7 +1220,7 @@ Public Class frmProcess
 
         Dim searchInfo As FileSearchInfo
 
-        If CBool(W32FindData.dwFileAttributes And 16) Then
+        If CBool(W32FindData.dwFileAttributes And FileAttributes.Directory) Then
           '-- Unterverzeichnisse
           If W32FindData.cFileName.StartsWith(".") = False Then
             ImportPath(sRoot & W32FindData.cFileName & IO.Path.DirectorySeparatorChar)
