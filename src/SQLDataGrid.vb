@@ -950,8 +950,9 @@ Public Class SQLDataGrid : Inherits DataGridView
                         End If
                         If fWhere Then
                             For i As Integer = 0 To tTables.Count - 1
-                                ' With a filter, the first filtered table whose stored state is FULLLOADED
-                                ' becomes the row source. It is joined back to the first table by
+                                ' With a filter, the first filtered table whose stored state is
+                                ' FULLLOADED becomes the row source; the FULLOADED entry holds a
+                                ' count, not a state. It is joined back to the first table by
                                 ' primary key, and the WHERE is not applied again. A missing
                                 ' FULLOADED entry reads as Nothing and converts to 0; a stored
                                 ' count of 1000000 or more disables this path.

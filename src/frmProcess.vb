@@ -951,10 +951,7 @@ Public Class frmProcess
           ' Closing the window acts like Cancel. The first attempt stops the work and keeps the
           ' dialog open; once CancelPressed is set and the worker has ended, the close goes
           ' through.
-          If CancelPressed = False Then
-            CancelProcess()
-            e.Cancel = True
-          ElseIf BGW.IsBusy Then
+          If CancelPressed = False OrElse BGW.IsBusy Then
             CancelProcess()
             e.Cancel = True
           End If
