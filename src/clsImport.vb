@@ -478,6 +478,11 @@ CheckC64Image:
                     ShowError("AddFile-Transaction rollback failed: " & SQLerr.ToString)
                 Finally
                     mTransaction.Dispose()
+                    ' The next file opens a new transaction, and the insert commands are built
+                    ' again for it.
+                    mTransaction = Nothing
+                    cmdInsertFile = Nothing
+                    cmdInsertC64File = Nothing
                 End Try
             End If
         End Try
@@ -1456,7 +1461,8 @@ CheckLoadZipFile:
                         If tProgName.Contains(":") Then
                             tProgName = tProgName.Replace(":", "?")
                         End If
-                        ActoinReadSTR = " -attach """ & ActFile.Path & """ -read """ & tProgName.ToLower & tExt & """ """ & tmpSrcFile & """"
+                        ' A quote would end the quoted argument, so there it is matched by '?'.
+                        ActoinReadSTR = " -attach """ & ActFile.Path & """ -read """ & tProgName.ToLower.Replace("""", "?") & tExt & """ """ & tmpSrcFile & """"
                         If StartProcess(ExternalProcess, C1541_Path, ActoinReadSTR) <> 0 OrElse Not FileExists(tmpSrcFile) Then
                             Result = tProgName
                         Else
@@ -2286,8 +2292,9 @@ CheckLoadZipFile:
         Catch myError As Exception
             ShowError("Fehler in der Datei: ", "", GetActPathWithSize(ActFile))
         Finally
-            ' For archive members this closes the member's stream too.
-            ReadHandle.Close()
+            ' For archive members this closes the member's stream too. A file that could not be
+            ' opened has no stream to close.
+            If Not ReadHandle Is Nothing Then ReadHandle.Close()
         End Try
     End Sub
 

@@ -53,7 +53,13 @@ Public Class ImportTests
         Next
         ' A file imported on its own before is found again under the same path, not doubled.
         RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_ImportFile, Folder & "tapes" & Path.DirectorySeparatorChar & "tape.t64"))
-        Dim Lines As List(Of String) = RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_ImportFolder, Folder))
+        ' A Lynx file that another program holds open is reported, and the import goes on.
+        File.WriteAllBytes(Folder & "held.lnx", Lynx({("HELD", 10, "P")}))
+        Dim Lines As List(Of String)
+        Using Held As New FileStream(Folder & "held.lnx", FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            Lines = RunJob(Sub() CallPrivate(Main, "ShowProcess", Actions.Action_ImportFolder, Folder))
+        End Using
+        Assert.Contains(Lines, Function(Line) Line.StartsWith("Fehler in der Datei: " & Folder & "held.lnx ("))
         Assert.Contains("Datei ist schon vorhanden: tape.t64", Lines)
         Assert.Contains(Lines, Function(Line) Line.StartsWith("Kein korrektes 'D64'-File: " & Folder & "broken.d64 ("))
         Assert.Contains("Unbekannte Dateiendung: notes.xyz", Lines)
