@@ -287,7 +287,7 @@ Partial Friend Class frmMain
 
                     ' A stored start program only applies when the caller gave no emulator. Its
                     ' fields split by "\" hold the emulator ID in the second place and the profile
-                    ' ID in the third.
+                    ' ID in the third. A profile that no longer exists leaves the emulator unset.
                     If iEmulID = 0 And Not IsDBNull(rwInfo.Item("tStartProg")) Then
                         'Emulator und Parameter hat eine Vorbelegung gespeichert
                         Dim tmpString As String() = Split(rwInfo.Item("tStartProg").ToString, "\")
@@ -299,6 +299,8 @@ Partial Friend Class frmMain
                                 'Parameter werden aus der Emulatorkonfiguration geholt
                                 If gEmulList(iEmulID).Profils.ContainsKey(CInt(tmpString(2))) Then
                                     Params = gEmulList(iEmulID).Profils(CInt(tmpString(2))).Params
+                                Else
+                                    iEmulID = 0
                                 End If
                             Else
                                 ' Parameters saved with the file take priority over the profile's
@@ -372,11 +374,11 @@ Partial Friend Class frmMain
                             Dim tmpString = Split(mtDateiarg, "\")
 
                             ' A file-type default is only used when it has exactly three fields.
-                            ' An emulator that no longer exists falls back to 0.
+                            ' An emulator or profile that no longer exists falls back to 0.
                             If tmpString.Length = 3 Then
                                 iEmulID = CInt(tmpString(1))
 
-                                If gEmulList.ContainsKey(iEmulID) Then
+                                If gEmulList.ContainsKey(iEmulID) AndAlso gEmulList(iEmulID).Profils.ContainsKey(CInt(tmpString(2))) Then
                                     'Auswahl des Parameterprofils
                                     Params = gEmulList(iEmulID).Profils(CInt(tmpString(2))).Params
                                 Else
@@ -463,6 +465,9 @@ Partial Friend Class frmMain
                                                 If sPrg.Contains("$") Then
                                                     mtReplace = Replace(mtReplace, "$", "*")
                                                 End If
+                                                ' A quote would end a quoted parameter, so "?"
+                                                ' matches it.
+                                                mtReplace = Replace(mtReplace, """", "?")
 
                                                 mtReplace = mtReplace.ToLower
                                             End If

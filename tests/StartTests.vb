@@ -113,8 +113,41 @@ Public Class StartTests
                 Assert.StartsWith(If(Param.EndsWith(">"), "Unbekannter Parameter: <$nothing$>", "Unvollständiger Parameter: <$filepath"), Messages.Last)
             Next
             Assert.Equal("2", Query("Select count(*) from History"))
+            ' A quote in the name is matched by "?", and the quoted argument holds.
+            Using Connection As New SQLiteConnection(ConnectionPath)
+                Connection.Open()
+                Execute(Connection, "Insert into C64Files (ID,MainFiles_ID,tProgram,iIndex,iSize) values (9,1,'SAY""HI',4,1)")
+            End Using
+            Assert.EndsWith(vbTab & "-autostart " & Folder & "games.d64:say?hi", StartWith(Vice, 9, "-autostart ""<$filepath$>:<$C64FileName$>"""))
         Finally
             gEmulList.Remove(Ccs.ID)
+            gEmulList.Remove(Vice.ID)
+        End Try
+    End Sub
+
+    <Fact> Public Sub AStartProfileThatIsGoneLeavesTheFileToTheDesktop()
+        Dim Vice As strEmu = AddEmulator(Emutype.VICE)
+        Dim D64Type As FileProperty = FileTypes.GetFileProperty(FileType.D64), OldStart As String = D64Type.StartProgram
+        Dim OldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", StubBin & Path.PathSeparator & OldPath)
+        Try
+            Choose(1, 1, FileType.D64)
+            ' The file's own start, then its type's.
+            D64Type.StartProgram = ""
+            Using Connection As New SQLiteConnection(ConnectionPath)
+                Connection.Open()
+                Execute(Connection, "Update C64Files set tStartProg=@0 where ID=1", CreateStartParam(Emutype.VICE, Vice.ID, 99))
+            End Using
+            Assert.StartsWith("xdg-open" & vbTab, StartAndLog(Sub() Tool("tbStart").PerformClick()).Last)
+            Using Connection As New SQLiteConnection(ConnectionPath)
+                Connection.Open()
+                Execute(Connection, "Update C64Files set tStartProg=NULL where ID=1")
+            End Using
+            D64Type.StartProgram = CreateStartParam(Emutype.VICE, Vice.ID, 99)
+            Assert.StartsWith("xdg-open" & vbTab, StartAndLog(Sub() Tool("tbStart").PerformClick()).Last)
+        Finally
+            D64Type.StartProgram = OldStart
+            Environment.SetEnvironmentVariable("PATH", OldPath)
             gEmulList.Remove(Vice.ID)
         End Try
     End Sub
