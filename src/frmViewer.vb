@@ -37,7 +37,7 @@ Public Class frmViewer
     Dim vChunkRef() As Byte
     Dim vChunkPos As Integer
     'ChunkID berechnen: Um wieviele chunks ist dieses byte vom Anfang des Streams entfernt
-    vChunkId = CInt((RowIndex * mColsPerRow) \ mChunkSize)
+    vChunkId = CInt((RowIndex * mColsPerRow + XPosIndex) \ mChunkSize)
     If Not mCache.ContainsKey(vChunkId) Then
       Me.Cursor = Cursors.WaitCursor
       Try
@@ -59,10 +59,10 @@ Public Class frmViewer
       End Try
       Me.Cursor = Cursors.Default
     End If
-    ' Rows per chunk times row width gives the row's start inside its chunk. With 65536 and 16,
-    ' row 5000 is in chunk 1 at 904*16 = 14464.
-    vChunkPos = (RowIndex Mod CInt(mChunkSize / mColsPerRow)) * mColsPerRow
-    Return mCache(vChunkId)(vChunkPos + XPosIndex)
+    ' The byte's offset in the file, taken modulo the chunk size, gives its place inside its
+    ' chunk. With 65536 and 16, row 5000 column 2 is in chunk 1 at 80002 - 65536 = 14466.
+    vChunkPos = (RowIndex * mColsPerRow + XPosIndex) Mod mChunkSize
+    Return mCache(vChunkId)(vChunkPos)
   End Function
 
   Public Sub New(ByVal SelectedFile As FileSearchInfo, ByVal FilePath As String)

@@ -158,6 +158,15 @@ Public Class FileCommandTests
                Assert.Equal({"C010:", "31", "32", "33", "34", Nothing}, HexRow(Viewer, 1).Take(6))
                Viewer.Close()
            End Sub)
+        ' Past 64 KB the last row of the first block of the file runs on into the second.
+        P00.AddRange(Enumerable.Range(0, 70000).Select(Function(i) CByte(i Mod 251)))
+        File.WriteAllBytes(Folder & "data.p00", P00.ToArray)
+        Viewer = New frmViewer(New FileSearchInfo(Folder & "data.p00", "data.p00", "") With {.FileTyp = FileType.P00}, Folder & "data.p00")
+        UI(Sub()
+               Viewer.Show()
+               Assert.Equal(Enumerable.Range(4095 * 16 - 20, 16).Select(Function(i) CByte(i Mod 251).ToString("X2")), HexRow(Viewer, 4095).Skip(1).Take(16))
+               Viewer.Close()
+           End Sub)
     End Sub
 
     <Fact> Public Sub DeleteRemovesRowsAndOnRequestTheFile()
@@ -229,6 +238,14 @@ Public Class FileCommandTests
         Assert.Equal("LINE ONE" & vbCr & "LINE TWO" & vbCr, File.ReadAllText(Target & "game.d64/NOTES.seq"))
         Assert.Equal(Hello, File.ReadAllBytes(Target & "tape.t64/TAPE.prg"))
         Assert.Equal(Other, File.ReadAllBytes(Target & "tape.t64/LATER.prg"))
+        ' A quote in a program's name does not end the name's argument to c1541.
+        Dim Quoted As String = NewFolder("quoted" & Guid.NewGuid.ToString("N").Substring(0, 6))
+        File.WriteAllBytes(Folder & "quote.d64", D64({("SAY""HI", &H82, Hello)}))
+        AddFile("quote.d64", FileType.D64, "", "SAY""HI.PRG")
+        ShowLists()
+        SelectRows("MainFileList", "tFilename", "quote.d64")
+        RunJob("EXTRACTPRG", Quoted, "cmdRecoverPath")
+        Assert.Equal(Hello, File.ReadAllBytes(Directory.GetFiles(Quoted & "quote.d64").Single))
     End Sub
 
     <Fact> Public Sub CompareTellsEqualAndDifferentPrograms()
