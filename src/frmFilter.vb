@@ -432,8 +432,8 @@ Public Class frmFilter
 
     ''' <summary>
     ''' Keeps free text typed into a value cell. Empty text clears the cell, and a size that is not
-    ''' numeric becomes "0". New values are added to ValueCol and to both item lists so the cell can
-    ''' keep them.
+    ''' numeric becomes "0". A value new to ValueCol or to this cell is added to ValueCol and to both
+    ''' item lists so the cell can keep it.
     ''' </summary>
     Private Sub dvFilter_CellLeave(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dvFilter.CellLeave
         If e.ColumnIndex = FILTER_COL.VALUE Then
@@ -453,12 +453,12 @@ Public Class frmFilter
                             If Not (IsNumeric(tString)) Then
                                 tString = "0"
                             Else
-                                Dim tInt As Integer = CInt(tString)
+                                Dim tInt As Integer
                                 Integer.TryParse(tString, tInt)
                             End If
                     End Select
-                    If Not (ValueCol.ContainsKey(tString)) Then
-                        ValueCol.Add(tString, tString)
+                    If Not (ValueCol.ContainsKey(tString)) OrElse Not CType(dvFilter(e.ColumnIndex, e.RowIndex), DataGridViewComboBoxCell).Items.Contains(tString) Then
+                        ValueCol(tString) = tString
                         With CType(dvFilter(e.ColumnIndex, e.RowIndex), DataGridViewComboBoxCell)
                             .Items.Add(tString)
                             cboDGV.Items.Add(tString)

@@ -234,12 +234,20 @@ Public Class BrowseTests
                    .EditingControl.Focus()
                    SendKeys.SendWait("HERO")
                    .CurrentCell = .Item(3, 1)
+                   ' And one for a size beyond the Integer range.
+                   Editor.cmdNewPos.PerformClick()
+                   DirectCast(.EditingControl, ComboBox).SelectedItem = TranslateText("Größe")
+                   CallPrivate(Editor, "FieldComboChanged", .EditingControl, EventArgs.Empty)
+                   .CurrentCell = .Item(4, 2)
+                   .EditingControl.Focus()
+                   SendKeys.SendWait("99999999999")
+                   .CurrentCell = .Item(3, 2)
                End With
                Editor.cmdOK.PerformClick()
            End Sub)
         WaitFor(Function() OpenForm("frmFilter") Is Nothing)
         Assert.True(Applicable)
-        Assert.Equal({":iFiletype:=:PRG", "and:tProgram:" & FilterCompare(0) & ":HERO"},
+        Assert.Equal({":iFiletype:=:PRG", "and:tProgram:" & FilterCompare(0) & ":HERO", "and:iSize:" & FilterCompare(0) & ":99999999999"},
                      CType(Config.Filters(2), clsFilter).Items.Values.Select(Function(i) i.Join & ":" & i.Field & ":" & i.Compare & ":" & i.Value))
         Config.Filters = Saved
         Run(Sub() CallPrivate(Main, "DoFilter", "NoFilter"))
