@@ -657,18 +657,18 @@ Module modDB
     Public Function MakeFieldName(ByVal tField As String, ByVal tName As String, Optional ByVal fTranslate As Boolean = True) As String
         If fTranslate Then
             tName = TranslateText(tName)
-            ' The name is placed inside [ ] as an alias, so square brackets in the translation are
-            ' replaced by "-". Dots are also replaced when a language file is set.
-            tName = Replace(tName, "[", "-")
-            tName = Replace(tName, "]", "-")
-            If Config("LanguageFile").Value <> "" Then tName = Replace(tName, ".", " ")
-            ' When the translation equals the field name, the bare field is returned with only its
-            ' first letter in uppercase, for example "name" becomes "Name", instead of an alias.
-            If tField.ToUpper = tName.ToUpper Then
-                Return UCase(Left(tName, 1)) & LCase(Mid(tName, 2))
-            Else
-                Return tField & " as [" & tName & "]"
-            End If
+        End If
+        ' The name, translated or not, is placed inside [ ] as an alias, so its square brackets are
+        ' replaced by "-". Dots are also replaced when a language file is set.
+        tName = Replace(tName, "[", "-")
+        tName = Replace(tName, "]", "-")
+        If Config("LanguageFile").Value <> "" Then tName = Replace(tName, ".", " ")
+        ' When the name equals the field name, the bare field is returned with only its
+        ' first letter in uppercase, for example "name" becomes "Name", instead of an alias.
+        If tField.ToUpper = tName.ToUpper Then
+            Return UCase(Left(tName, 1)) & LCase(Mid(tName, 2))
+        Else
+            Return tField & " as [" & tName & "]"
         End If
     End Function
 
