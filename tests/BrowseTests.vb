@@ -226,22 +226,17 @@ Public Class BrowseTests
            End Function)
         UI(Sub()
                With Editor.dvFilter
-                   ' A new row for the C64 file name, whose value is typed.
-                   Editor.cmdNewPos.PerformClick()
-                   DirectCast(.EditingControl, ComboBox).SelectedItem = TranslateText("C64-Datei")
-                   CallPrivate(Editor, "FieldComboChanged", .EditingControl, EventArgs.Empty)
-                   .CurrentCell = .Item(4, 1)
-                   .EditingControl.Focus()
-                   SendKeys.SendWait("HERO")
-                   .CurrentCell = .Item(3, 1)
-                   ' And one for a size beyond the Integer range.
-                   Editor.cmdNewPos.PerformClick()
-                   DirectCast(.EditingControl, ComboBox).SelectedItem = TranslateText("Größe")
-                   CallPrivate(Editor, "FieldComboChanged", .EditingControl, EventArgs.Empty)
-                   .CurrentCell = .Item(4, 2)
-                   .EditingControl.Focus()
-                   SendKeys.SendWait("99999999999")
-                   .CurrentCell = .Item(3, 2)
+                   ' New rows for the C64 file name and for a size beyond the Integer range, whose
+                   ' values are typed.
+                   For Each Condition In {(Row:=1, Field:="C64-Datei", Value:="HERO"), (Row:=2, Field:="Größe", Value:="99999999999")}
+                       Editor.cmdNewPos.PerformClick()
+                       DirectCast(.EditingControl, ComboBox).SelectedItem = TranslateText(Condition.Field)
+                       CallPrivate(Editor, "FieldComboChanged", .EditingControl, EventArgs.Empty)
+                       .CurrentCell = .Item(4, Condition.Row)
+                       .EditingControl.Focus()
+                       SendKeys.SendWait(Condition.Value)
+                       .CurrentCell = .Item(3, Condition.Row)
+                   Next
                End With
                Editor.cmdOK.PerformClick()
            End Sub)
